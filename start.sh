@@ -1,0 +1,11 @@
+#!/usr/bin/env bash
+# Builds the program and starts it in its own folder, with the stand-ins from stubs/ in place.
+set -eu
+top=$(cd "$(dirname "$0")" && pwd)
+dotnet build "$top/src/GarvoLor.vbproj" -nologo -v q | grep -E " error |Build succeeded" | sort -u
+app="$top/src/bin/Debug/net48"
+# The Windows registry key that the program reads at start (stubs/registry).
+mkdir -p "$app/registry"; cp -rn "$top/stubs/registry/." "$app/registry/"
+export MONO_REGISTRY_PATH="$app/registry" MONO_IOMAP=all
+cd "$app"
+exec mono GarvoLor.exe "$@"

@@ -1,0 +1,19 @@
+Public Class StartTests
+    <Fact>
+    Public Sub FirstStartIsATrialThatAsksForSettingsAndLogsTheLogin()
+        CleanAppDir()
+        Dim main As New GarvoLor.MainForm
+        Ui.Run(Sub()
+                   main.Show()
+                   Pump(200)
+               End Sub)
+        Try
+            Assert.EndsWith(" (Trial)", main.Text)
+            Assert.Contains(Messages, Function(m) m.Contains("Please create your settings"))
+            Dim log As String = File.ReadAllText(AppDir() & Date.Now.ToString("yyyyMMdd") & "commonlog.txt")
+            Assert.Contains("Login: ", log)
+        Finally
+            main.Close()
+        End Try
+    End Sub
+End Class
