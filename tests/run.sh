@@ -2,6 +2,7 @@
 # Builds the program and its tests, then runs the tests under Mono with an X display.
 # Prints the closing line "P passed, F failed".
 set -u
+log=$(mktemp)
 top=$(cd "$(dirname "$0")/.." && pwd)
 cd "$top"
 dotnet build tests/GarvoLor.Tests/GarvoLor.Tests.vbproj -nologo -v q 2>&1 | grep -E " error |Build succeeded|FAILED" | sort -u
@@ -11,13 +12,14 @@ runner=$(ls -d ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48 2>/dev/n
 reg=$(mktemp -d); cp -r stubs/registry/. "$reg/"
 export MONO_REGISTRY_PATH="$reg" MONO_IOMAP=all
 if [ -z "${DISPLAY:-}" ]; then
-  Xvfb :77 -screen 0 1280x1024x24 >/dev/null 2>&1 & xvfb=$!
-  export DISPLAY=:77; sleep 1
+  d=77; while [ -e /tmp/.X$d-lock ]; do d=$((d + 1)); done
+  Xvfb :$d -screen 0 1280x1024x24 >/dev/null 2>&1 & xvfb=$!
+  export DISPLAY=:$d; sleep 1
 fi
-mono "$runner/xunit.console.exe" "$out/GarvoLor.Tests.dll" -noshadow -parallel none ${TESTS_FILTER:-} 2>&1 | tee /tmp/garvolor-tests.log
+mono "$runner/xunit.console.exe" "$out/GarvoLor.Tests.dll" -noshadow -parallel none ${TESTS_FILTER:-} 2>&1 | tee "$log"
 [ -n "${xvfb:-}" ] && kill "$xvfb" 2>/dev/null
 rm -rf "$reg"
-line=$(grep -E "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+" /tmp/garvolor-tests.log | tail -1)
+line=$(grep -E "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+" "$log" | tail -1)
 total=$(echo "$line" | sed -E 's/.*Total: ([0-9]+).*/\1/'); errors=$(echo "$line" | sed -E 's/.*Errors: ([0-9]+).*/\1/')
 failed=$(echo "$line" | sed -E 's/.*Failed: ([0-9]+).*/\1/'); skipped=$(echo "$line" | sed -E 's/.*Skipped: ([0-9]+).*/\1/')
 if [ -z "$line" ]; then echo "0 passed, 1 failed"; exit 1; fi
