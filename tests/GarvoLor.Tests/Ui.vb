@@ -75,4 +75,13 @@ Public Module Ui
         Messages.Clear()
         OnDialog = Nothing
     End Sub
+
+    ''' <summary>Writes QBAMSettings.dat as the Settings dialog does, so MainForm starts with these values.</summary>
+    Public Sub SaveSettings(ByVal values As Collections.Specialized.ListDictionary)
+        Dim ms As New MemoryStream
+        Dim sf As New Runtime.Serialization.Formatters.Soap.SoapFormatter
+        sf.Serialize(ms, values)
+        Dim c As New GarvoLor.Cryptographer(New Security.Cryptography.RijndaelManaged)
+        File.WriteAllText(AppDir() & "QBAMSettings.dat", c.Encrypt(Text.Encoding.UTF8.GetString(ms.ToArray())))
+    End Sub
 End Module
