@@ -1,0 +1,208 @@
+Imports System.Collections.Specialized
+
+''' <summary>
+''' The card form as MainForm opens it, charging against the gateway stand-in (GARVOLOR_GATEWAY_PORT)
+''' and the PayPal stand-in.
+''' </summary>
+Public Class CCFormTests
+
+    Private Shared Function Gateway() As String
+        Return "http://127.0.0.1:" & Environment.GetEnvironmentVariable("GARVOLOR_GATEWAY_PORT") & "/"
+    End Function
+
+    ''' <summary>Settings for provider, then MainForm started as a user starts it.</summary>
+    Private Shared Function StartMain(ByVal provider As String, Optional ByVal cpAccount As Boolean = False) As GarvoLor.MainForm
+        CleanAppDir()
+        Dim s As New Collections.Specialized.ListDictionary
+        s("PaymentProvider") = provider
+        s("AuthNetServer") = Gateway()
+        s("AuthNetARBServer") = Gateway()
+        s("AuthNetLogin") = "login"
+        s("AuthNetTransKey") = "key"
+        s("TestCheck") = False
+        s("CPAccount") = cpAccount
+        s("HPSServer") = Gateway()
+        s("HPSUserName") = "user"
+        s("HPSPassword") = "secret"
+        s("PayPalUserName") = "user"
+        s("PayPalPassword") = "secret"
+        s("PayPalSignature") = "signature"
+        s("PayPalServer") = Gateway()
+        s("txAllowed") = "SalesReceipt,ReceivePayment,CreditMemo,Invoice"
+        s("paymentAllowed") = "Visa,MasterCard"
+        SaveSettings(s)
+        Dim main As New GarvoLor.MainForm
+        Ui.Run(Sub()
+                   main.Show()
+                   Pump(200)
+               End Sub)
+        Return main
+    End Function
+
+    ' The card form opened last.
+    Private Shared Function OpenCCForm() As GarvoLor.CCForm
+        Return Application.OpenForms.OfType(Of GarvoLor.CCForm)().LastOrDefault()
+    End Function
+
+    ' Closes MainForm and the card forms it left open.
+    Private Shared Sub CloseAll(ByVal main As GarvoLor.MainForm)
+        For Each f As GarvoLor.CCForm In Application.OpenForms.OfType(Of GarvoLor.CCForm)().ToList()
+            f.Close()
+        Next
+        main.Close()
+    End Sub
+
+    Private Shared Function Terminal(ByVal main As GarvoLor.MainForm) As GarvoLor.CCForm
+        Ui.Run(Sub()
+                   main.ManualPaymentBtn.PerformClick()
+                   Pump(100)
+               End Sub)
+        Return OpenCCForm()
+    End Function
+
+    Private Shared Sub Fill(ByVal ccf As GarvoLor.CCForm, ByVal card As String, ByVal expiry As String, ByVal amount As String)
+        ccf.CardNumBox.Text = card
+        ccf.ExpDateBox.Text = expiry
+        ccf.CardCodeBox.Text = "123"
+        ccf.FirstNameBox.Text = "Ann"
+        ccf.LastNameBox.Text = "Smith"
+        ccf.AddressBox.Text = "1 Main St"
+        ccf.ZipBox.Text = "12345"
+        ccf.InvoiceNumBox.Text = "INV-1"
+        ccf.AmountBox.Text = amount
+    End Sub
+
+    Private Shared Sub Click(ByVal b As Button)
+        Ui.Run(Sub()
+                   b.PerformClick()
+                   Pump(100)
+               End Sub)
+    End Sub
+
+    Private Shared Function Future() As String
+        Return Date.Today.AddYears(2).ToString("MMyy")
+    End Function
+
+    Private Shared Function DayLog(ByVal name As String) As XmlDocument
+        Dim doc As New XmlDocument
+        doc.Load(AppDir() & Date.Now.ToString("yyyyMMdd") & name)
+        Return doc
+    End Function
+
+    <Theory>
+    <InlineData("Authorize.Net")>
+    <InlineData("HPS")>
+    <InlineData("PayPal")>
+    Public Sub VirtualTerminalApprovesAGoodCardAndDeclinesBadOnesWithTheirReason(ByVal provider As String)
+        Dim main As GarvoLor.MainForm = StartMain(provider)
+        Try
+            Dim ccf As GarvoLor.CCForm = Terminal(main)
+            Fill(ccf, "4111111111111111", Future(), "25.00")
+            Click(ccf.ChargeButton)
+            Assert.Contains("Approved", ccf.ResultLabel.Text)
+            Assert.False(ccf.ChargeButton.Enabled)
+            Dim trans As XmlDocument = DayLog("transactionlog.xml")
+            Assert.Equal(provider, trans.SelectSingleNode("//Transaction/Provider").InnerText)
+            Assert.Equal("Approved", trans.SelectSingleNode("//Transaction/Result").InnerText)
+            Dim transId As String = trans.SelectSingleNode("//Transaction/TransID").InnerText
+            Assert.NotEqual(String.Empty, transId)
+            Assert.Contains("TransID: " & transId, ccf.ResultLabel.Text)
+            Dim sale As XmlNode = DayLog("saleslog.xml").SelectSingleNode("/Sales/Sale")
+            Assert.Equal("Ann Smith|INV-1|25.00|" & provider & "|" & transId, _
+                         String.Join("|", {"Customer", "InvoiceNum", "Amount", "Provider", "TransID"}.Select(Function(n) sale(n).InnerText)))
+            ccf.Close()
+
+            ' A bad number, an expired card and a zero amount are each declined with a reason,
+            ' and none of them reaches the sales log.
+            For Each bad As String() In {New String() {"4111111111111112", Future(), "25.00"},
+                                         New String() {"4111111111111111", "0120", "25.00"},
+                                         New String() {"4111111111111111", Future(), "0"}}
+                ccf = Terminal(main)
+                Fill(ccf, bad(0), bad(1), bad(2))
+                Click(ccf.ChargeButton)
+                Assert.StartsWith("Transaction declined. ", ccf.ResultLabel.Text)
+                Assert.True(ccf.ResultLabel.Text.Length > "Transaction declined. ".Length + 5, ccf.ResultLabel.Text)
+                Assert.True(ccf.ChargeButton.Enabled)
+                ccf.Close()
+            Next
+            Assert.Equal(1, DayLog("saleslog.xml").SelectNodes("/Sales/Sale").Count)
+            Assert.Equal(4, DayLog("transactionlog.xml").SelectNodes("//Transaction").Count)
+        Finally
+            CloseAll(main)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MissingCardNumberOrAmountIsToldBeforeAnythingIsSent()
+        Dim main As GarvoLor.MainForm = StartMain("Authorize.Net")
+        Try
+            Dim ccf As GarvoLor.CCForm = Terminal(main)
+            Fill(ccf, "", Future(), "25.00")
+            Click(ccf.ChargeButton)
+            Assert.Contains(Messages, Function(m) m.Contains("card number"))
+            Fill(ccf, "4111111111111111", Future(), "")
+            Click(ccf.StoreButton)
+            Assert.Contains(Messages, Function(m) m.Contains("amount"))
+            Assert.False(File.Exists(AppDir() & Date.Now.ToString("yyyyMMdd") & "transactionlog.xml"))
+            Assert.Empty(Directory.GetFiles(AppDir(), "ANETSTORE*"))
+        Finally
+            CloseAll(main)
+        End Try
+    End Sub
+
+    ''' <summary>A reader types track 1, track 2 and Enter; a card-present account sends the track.</summary>
+    <Fact>
+    Public Sub ASwipeFillsTheCardAndGoesAsACardPresentCharge()
+        Dim main As GarvoLor.MainForm = StartMain("Authorize.Net", True)
+        Try
+            Dim ccf As GarvoLor.CCForm = Terminal(main)
+            ccf.AmountBox.Text = "12.50"
+            Dim yymm As String = Date.Today.AddYears(2).ToString("yyMM")
+            Dim swipe As String = "%B4111111111111111^SMITH/ANN ^" & yymm & "1010000000?;4111111111111111=" & yymm & "101?" & vbCr
+            ' Each character reaches the focused field as the character message a keyboard sends.
+            Dim wndProc As Reflection.MethodInfo = GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+            For Each c As Char In swipe
+                wndProc.Invoke(ccf.AmountBox, {Message.Create(ccf.AmountBox.Handle, &H102, New IntPtr(AscW(c)), IntPtr.Zero)})
+            Next
+            Assert.Equal("4111111111111111|ANN|SMITH|" & yymm.Substring(2) & yymm.Substring(0, 2) & "|12.50", _
+                         String.Join("|", {ccf.CardNumBox.Text, ccf.FirstNameBox.Text, ccf.LastNameBox.Text, ccf.ExpDateBox.Text, ccf.AmountBox.Text}))
+            Click(ccf.ChargeButton)
+            Assert.Contains("Approved", ccf.ResultLabel.Text)
+            Dim transId As String = DayLog("transactionlog.xml").SelectSingleNode("//Transaction/TransID").InnerText
+            Assert.Contains("TransID: " & transId, ccf.ResultLabel.Text)
+        Finally
+            CloseAll(main)
+        End Try
+    End Sub
+
+    <Theory>
+    <InlineData("Authorize.Net", "ANETSTORE")>
+    <InlineData("HPS", "HPSSTORE")>
+    Public Sub StoreWritesABatchThatProcessPaymentListsAndCharges(ByVal provider As String, ByVal prefix As String)
+        Dim main As GarvoLor.MainForm = StartMain(provider)
+        Try
+            Assert.False(main.ProcessPaymentBtn.Enabled)
+            Dim ccf As GarvoLor.CCForm = Terminal(main)
+            Fill(ccf, "4111111111111111", Future(), "30.00")
+            Click(ccf.StoreButton)
+            Dim stored() As String = Directory.GetFiles(AppDir(), prefix & "*")
+            Assert.Single(stored)
+            Assert.True(main.ProcessPaymentBtn.Enabled)
+            Dim listed As String = Nothing, result As String = Nothing
+            Ui.OnDialog = Sub(d As Form)
+                              Dim pb As GarvoLor.ProcessBatchPayments = DirectCast(d, GarvoLor.ProcessBatchPayments)
+                              listed = CStr(pb.ListBox1.Items(0))
+                              pb.ListBox1.SelectedIndex = 0
+                              pb.ProcessButton.PerformClick()
+                              result = pb.Label1.Text
+                              d.Close()
+                          End Sub
+            Click(main.ProcessPaymentBtn)
+            Assert.Equal(Path.GetFileName(stored(0)), listed)
+            Assert.StartsWith("AuthCode: ", result)
+            Assert.Equal("Approved", DayLog("transactionlog.xml").SelectSingleNode("//Transaction/Result").InnerText)
+        Finally
+            CloseAll(main)
+        End Try
+    End Sub
+End Class
