@@ -15,8 +15,11 @@ if [ -z "${DISPLAY:-}" ]; then
   d=77; while [ -e /tmp/.X$d-lock ]; do d=$((d + 1)); done
   Xvfb :$d -screen 0 1280x1024x24 >/dev/null 2>&1 & xvfb=$!
   export DISPLAY=:$d; sleep 1
+  # A window manager, as on a desktop: minimizing a window needs one.
+  command -v openbox >/dev/null && { openbox >/dev/null 2>&1 & wm=$!; sleep 1; }
 fi
 mono "$runner/xunit.console.exe" "$out/GarvoLor.Tests.dll" -noshadow -parallel none ${TESTS_FILTER:-} 2>&1 | tee "$log"
+[ -n "${wm:-}" ] && kill "$wm" 2>/dev/null
 [ -n "${xvfb:-}" ] && kill "$xvfb" 2>/dev/null
 rm -rf "$reg"
 line=$(grep -E "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+" "$log" | tail -1)
