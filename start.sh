@@ -6,6 +6,8 @@ dotnet build "$top/src/GarvoLor.vbproj" -nologo -v q | grep -E " error |Build su
 app="$top/src/bin/Debug/net48"
 # The Windows registry key that the program reads at start (stubs/registry).
 mkdir -p "$app/registry"; cp -rn "$top/stubs/registry/." "$app/registry/"
+# The QuickBooks stand-in's sample company data (stubs/QuickBooks), kept once it is there.
+cp -n "$top"/stubs/QuickBooks/*.xml "$app/"
 export MONO_REGISTRY_PATH="$app/registry" MONO_IOMAP=all
 cd "$app"
 exec mono GarvoLor.exe "$@"
