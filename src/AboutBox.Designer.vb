@@ -21,7 +21,6 @@ Partial Class AboutBox
     Private Sub InitializeComponent()
         Me.LabelProductName = New System.Windows.Forms.Label
         Me.LabelVersion = New System.Windows.Forms.Label
-        Me.LabelCopyright = New System.Windows.Forms.Label
         Me.LabelQBInfo = New System.Windows.Forms.Label
         Me.OKButton = New System.Windows.Forms.Button
         Me.SuspendLayout()
@@ -42,29 +41,21 @@ Partial Class AboutBox
         Me.LabelVersion.TabIndex = 1
         Me.LabelVersion.Text = "Version"
         '
-        'LabelCopyright
-        '
-        Me.LabelCopyright.Location = New System.Drawing.Point(12, 64)
-        Me.LabelCopyright.Name = "LabelCopyright"
-        Me.LabelCopyright.Size = New System.Drawing.Size(330, 20)
-        Me.LabelCopyright.TabIndex = 2
-        Me.LabelCopyright.Text = "Copyright"
-        '
         'LabelQBInfo
         '
-        Me.LabelQBInfo.Location = New System.Drawing.Point(12, 90)
+        Me.LabelQBInfo.Location = New System.Drawing.Point(12, 64)
         Me.LabelQBInfo.Name = "LabelQBInfo"
         Me.LabelQBInfo.Size = New System.Drawing.Size(330, 20)
-        Me.LabelQBInfo.TabIndex = 3
+        Me.LabelQBInfo.TabIndex = 2
         Me.LabelQBInfo.Text = "QuickBooks"
         '
         'OKButton
         '
-        Me.OKButton.DialogResult = System.Windows.Forms.DialogResult.Cancel
-        Me.OKButton.Location = New System.Drawing.Point(267, 120)
+        Me.OKButton.DialogResult = System.Windows.Forms.DialogResult.OK
+        Me.OKButton.Location = New System.Drawing.Point(267, 94)
         Me.OKButton.Name = "OKButton"
         Me.OKButton.Size = New System.Drawing.Size(75, 23)
-        Me.OKButton.TabIndex = 4
+        Me.OKButton.TabIndex = 3
         Me.OKButton.Text = "&OK"
         '
         'AboutBox
@@ -73,10 +64,9 @@ Partial Class AboutBox
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.CancelButton = Me.OKButton
-        Me.ClientSize = New System.Drawing.Size(354, 155)
+        Me.ClientSize = New System.Drawing.Size(354, 129)
         Me.Controls.Add(Me.LabelProductName)
         Me.Controls.Add(Me.LabelVersion)
-        Me.Controls.Add(Me.LabelCopyright)
         Me.Controls.Add(Me.LabelQBInfo)
         Me.Controls.Add(Me.OKButton)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
@@ -91,7 +81,6 @@ Partial Class AboutBox
     End Sub
     Friend WithEvents LabelProductName As System.Windows.Forms.Label
     Friend WithEvents LabelVersion As System.Windows.Forms.Label
-    Friend WithEvents LabelCopyright As System.Windows.Forms.Label
     Friend WithEvents LabelQBInfo As System.Windows.Forms.Label
     Friend WithEvents OKButton As System.Windows.Forms.Button
 

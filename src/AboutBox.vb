@@ -9,11 +9,6 @@ Public Class AboutBox
         Me.Text = "About " & My.Application.Info.Title
         LabelProductName.Text = My.Application.Info.ProductName
         LabelVersion.Text = "Version " & My.Application.Info.Version.ToString
-        LabelCopyright.Text = My.Application.Info.Copyright
         LabelQBInfo.Text = "QuickBooks: " & QBInfo
-    End Sub
-
-    Private Sub OKButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OKButton.Click
-        Me.Close()
     End Sub
 End Class

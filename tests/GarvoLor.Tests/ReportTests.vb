@@ -15,25 +15,16 @@ Public Class ReportTests
         Return main
     End Function
 
-    Private Function MenuItem(ByVal items As Menu.MenuItemCollection, ByVal text As String) As MenuItem
-        For Each m As MenuItem In items
-            If m.Text.Replace("&", "") = text Then Return m
-            Dim inner As MenuItem = MenuItem(m.MenuItems, text)
-            If inner IsNot Nothing Then Return inner
-        Next
-        Return Nothing
-    End Function
-
-    ''' <summary>Picks menu text; the day dialog that opens gets the day picked (and check run on it) and OK.</summary>
-    Private Sub Pick(ByVal main As GarvoLor.MainForm, ByVal text As String, ByVal picked As Date, Optional ByVal check As Action(Of MonthCalendar) = Nothing)
+    ''' <summary>Clicks item; the day dialog that opens gets the day picked (and check run on its calendar) and OK.</summary>
+    Private Sub Pick(ByVal item As MenuItem, ByVal picked As Date, Optional ByVal check As Action(Of MonthCalendar) = Nothing)
         Ui.OnDialog = Sub(f As Form)
-                          Dim cal As MonthCalendar = CType(f.Controls.Find("MonthCalendar1", True)(0), MonthCalendar)
-                          cal.SetDate(picked)
-                          If check IsNot Nothing Then check(cal)
-                          CType(f.Controls.Find("OK_Button", True)(0), Button).PerformClick()
+                          Dim d = DirectCast(f, GarvoLor.DateMonthDialog)
+                          d.MonthCalendar1.SetDate(picked)
+                          If check IsNot Nothing Then check(d.MonthCalendar1)
+                          d.OK_Button.PerformClick()
                       End Sub
         Ui.Run(Sub()
-                   MenuItem(main.Menu.MenuItems, text).PerformClick()
+                   item.PerformClick()
                    Pump(300)
                End Sub)
     End Sub
@@ -45,17 +36,18 @@ Public Class ReportTests
             Dim shown As String = ""
             Dim about = Sub()
                             Ui.OnDialog = Sub(f As Form)
-                                              shown = String.Join("|", f.Controls.Cast(Of Control)().Select(Function(c) c.Text))
+                                              Dim a = DirectCast(f, GarvoLor.AboutBox)
+                                              shown = a.LabelVersion.Text & "|" & a.LabelQBInfo.Text
                                               f.Close()
                                           End Sub
-                            Ui.Run(Sub() MenuItem(main.Menu.MenuItems, "About").PerformClick())
+                            Ui.Run(Sub() main.MenuItem4.PerformClick())
                         End Sub
             about()
-            Assert.Contains("Version " & GetType(GarvoLor.MainForm).Assembly.GetName().Version.ToString, shown)
-            Assert.Contains("QuickBooks: |", shown)
+            Assert.StartsWith("Version " & GetType(GarvoLor.MainForm).Assembly.GetName().Version.ToString, shown)
+            Assert.EndsWith("|QuickBooks: ", shown)
             main.qbAccess = New GarvoLor.qbAccessViaQBxml("QBD") With {.QBInfo = "QBDV13.0R1.0"}
             about()
-            Assert.Contains("QuickBooks: QBDV13.0R1.0", shown)
+            Assert.EndsWith("|QuickBooks: QBDV13.0R1.0", shown)
         Finally
             main.Close()
         End Try
@@ -69,7 +61,7 @@ Public Class ReportTests
                 File.WriteAllText(AppDir() & name, "<Transactions/>")
             Next
             Dim bolded As Date() = Nothing
-            Pick(main, "Transaction Report", Day, Sub(cal) bolded = cal.BoldedDates)
+            Pick(main.MenuItem16, Day, Sub(cal) bolded = cal.BoldedDates)
             Assert.Equal({New Date(2024, 3, 2), Day}, bolded.OrderBy(Function(d) d).ToArray())
         Finally
             main.Close()
@@ -80,14 +72,14 @@ Public Class ReportTests
     Public Sub TheLogViewsOpenThePickedDaysLogOrSayItIsNotYetAvailable()
         Dim main As GarvoLor.MainForm = StartMain()
         Try
-            Pick(main, "View Transaction Log", Day)
-            Pick(main, "View Application Log", Day)
-            Pick(main, "Transaction Report", Day)
-            Pick(main, "Sales Report", Day)
+            Pick(main.MenuItem19, Day)
+            Pick(main.MenuItem10, Day)
+            Pick(main.MenuItem16, Day)
+            Pick(main.MenuItem17, Day)
             Assert.Equal({"Transaction log not yet available.", "Log not yet available.", "Transaction log not yet available.", "Sales log not yet available."}, Messages.ToArray())
             ' Today has the log of the start; opening it names that day's file.
             Messages.Clear()
-            Pick(main, "View Application Log", Date.Today)
+            Pick(main.MenuItem10, Date.Today)
             Assert.Contains(Messages, Function(m) m.EndsWith(Date.Today.ToString("yyyyMMdd") & "commonlog.txt"))
         Finally
             main.Close()
@@ -110,14 +102,14 @@ Public Class ReportTests
             sale("Customer") = "Charles Babbage"
             GarvoLor.common.appendLogEntry("20240314saleslog.xml", "Sales", "Sale", sale)
 
-            Pick(main, "Transaction Report", Day)
+            Pick(main.MenuItem16, Day)
             Dim html As String = File.ReadAllText(AppDir() & "Transactionreport.html")
             For Each s As String In {"<th>Provider</th>", "<th>CardNumber</th>", "<td>AB12CD</td>", "<td>12.50</td>", "<td>Ada Lovelace</td>", "<td>XXXXXXXXXXXX1111</td>"}
                 Assert.Contains(s, html)
             Next
             Assert.DoesNotContain("99.00", html)
 
-            Pick(main, "Sales Report", Day)
+            Pick(main.MenuItem17, Day)
             html = File.ReadAllText(AppDir() & "salesreport.html")
             Assert.Contains("Sales Report", html)
             Assert.Equal(3, html.Split({"<tr>"}, StringSplitOptions.None).Length - 1)
