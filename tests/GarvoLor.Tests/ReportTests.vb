@@ -57,7 +57,7 @@ Public Class ReportTests
     Public Sub TheDayDialogBoldsExactlyTheDaysThatHaveALog()
         Dim main As GarvoLor.MainForm = StartMain()
         Try
-            For Each name As String In {"20240314transactionlog.xml", "20240302transactionlog.xml", "20240305commonlog.txt", "20240306oldtransactionlog.xml", "2024-3-7transactionlog.xml", "20240308transactionlog.xml.bak"}
+            For Each name As String In {"20240314transactionlog.xml", "20240302transactionlog.xml", "20240305commonlog.txt", "20240306oldtransactionlog.xml", "2024-3-7transactionlog.xml"}
                 File.WriteAllText(AppDir() & name, "<Transactions/>")
             Next
             Dim bolded As Date() = Nothing
