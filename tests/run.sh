@@ -8,6 +8,16 @@ cd "$top"
 dotnet build tests/GarvoLor.Tests/GarvoLor.Tests.vbproj -nologo -v q 2>&1 | grep -E " error |Build succeeded|FAILED" | sort -u
 out=tests/GarvoLor.Tests/bin/Debug/net48
 [ -f "$out/GarvoLor.Tests.dll" ] || { echo "0 passed, 1 failed"; exit 1; }
+# The card gateways' stand-in (stubs/Gateway) on a free port, which the tests read from GARVOLOR_GATEWAY_PORT.
+dotnet build stubs/Gateway/Gateway.vbproj -nologo -v q 2>&1 | grep -E " error |FAILED" | sort -u
+for try in 1 2 3 4 5; do
+  port=$((20000 + RANDOM % 20000))
+  (exec 3<>/dev/tcp/127.0.0.1/$port) 2>/dev/null && continue
+  mono stubs/Gateway/bin/Debug/net48/Gateway.exe $port >/dev/null 2>&1 & gateway=$!
+  for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/$port) 2>/dev/null && break; sleep 0.1; done
+  kill -0 $gateway 2>/dev/null && break
+done
+export GARVOLOR_GATEWAY_PORT=$port
 runner=$(ls -d ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48 2>/dev/null)
 reg=$(mktemp -d); cp -r stubs/registry/. "$reg/"
 export MONO_REGISTRY_PATH="$reg" MONO_IOMAP=all
@@ -18,6 +28,7 @@ if [ -z "${DISPLAY:-}" ]; then
 fi
 mono "$runner/xunit.console.exe" "$out/GarvoLor.Tests.dll" -noshadow -parallel none ${TESTS_FILTER:-} 2>&1 | tee "$log"
 [ -n "${xvfb:-}" ] && kill "$xvfb" 2>/dev/null
+[ -n "${gateway:-}" ] && kill "$gateway" 2>/dev/null
 rm -rf "$reg"
 line=$(grep -E "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+" "$log" | tail -1)
 total=$(echo "$line" | sed -E 's/.*Total: ([0-9]+).*/\1/'); errors=$(echo "$line" | sed -E 's/.*Errors: ([0-9]+).*/\1/')

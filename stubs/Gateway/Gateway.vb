@@ -57,43 +57,6 @@ Public Module Gateway
 
     ' ---- rules shared by every gateway ----
 
-    Private Function Luhn(ByVal number As String) As Boolean
-        If number Is Nothing Then Return False
-        number = number.Replace(" ", "").Replace("-", "")
-        If number.Length < 12 OrElse number.Length > 19 Then Return False
-        Dim sum As Integer = 0
-        For i As Integer = 0 To number.Length - 1
-            Dim c As Char = number(number.Length - 1 - i)
-            If Not Char.IsDigit(c) Then Return False
-            Dim d As Integer = AscW(c) - 48
-            If i Mod 2 = 1 Then
-                d *= 2
-                If d > 9 Then d -= 9
-            End If
-            sum += d
-        Next
-        Return sum Mod 10 = 0
-    End Function
-
-    Private Function Money(ByVal s As String) As Decimal
-        Dim v As Decimal
-        If Decimal.TryParse(s, NumberStyles.Number, CultureInfo.InvariantCulture, v) Then Return v
-        Return 0
-    End Function
-
-    ' An expiry as month and four-digit year, from MMYY, MM/YY, MMYYYY or YYYY-MM (ARB).
-    Private Sub ReadExpiry(ByVal s As String, ByRef month As Integer, ByRef year As Integer)
-        month = 0 : year = 0
-        If s Is Nothing Then Exit Sub
-        s = s.Trim()
-        If s.Length = 7 AndAlso s(4) = "-"c Then s = s.Substring(5) & s.Substring(0, 4)
-        s = s.Replace("/", "").Replace("-", "")
-        If Not IsNumeric(s) OrElse (s.Length <> 4 AndAlso s.Length <> 6) Then Exit Sub
-        month = CInt(s.Substring(0, 2))
-        year = CInt(s.Substring(2))
-        If year < 100 Then year += 2000
-    End Sub
-
     ' Card number and expiry (MMYY) read from a magnetic track 1 (%B number ^ name ^ YYMM...) or 2 (;number=YYMM...).
     Private Sub ReadTrack(ByVal track As String, ByRef number As String, ByRef expiry As String)
         If String.IsNullOrEmpty(track) Then Exit Sub
@@ -113,16 +76,12 @@ Public Module Gateway
         If d.Length >= 4 Then expiry = d.Substring(2, 2) & d.Substring(0, 2)
     End Sub
 
-    ' Why a sale cannot go through: "" when it can, else "login", "number", "date", "expired" or "amount".
+    ' Why a sale cannot go through: "" when it can, else "login" or what SaleFault says.
     Private Function SaleFault(ByVal login As String, ByVal key As String, ByVal number As String, ByVal expiry As String, ByVal amount As String) As String
         If String.IsNullOrEmpty(login) OrElse String.IsNullOrEmpty(key) Then Return "login"
-        If Not Luhn(number) Then Return "number"
         Dim month, year As Integer
         ReadExpiry(expiry, month, year)
-        If month < 1 OrElse month > 12 Then Return "date"
-        If New Date(year, month, 1).AddMonths(1) <= Date.Today Then Return "expired"
-        If Money(amount) <= 0 Then Return "amount"
-        Return ""
+        Return CardFault(number, month, year, amount)
     End Function
 
     ' Why a refund cannot go through: "" when it can, else "login", "unknown", "amount" or "over".
@@ -146,19 +105,6 @@ Public Module Gateway
             sb.Append(chars(rnd.Next(chars.Length)))
         Next
         Return sb.ToString()
-    End Function
-
-    Private Function AvsResult(ByVal address As String, ByVal zip As String) As String
-        Dim a As Boolean = Not String.IsNullOrEmpty(address)
-        Dim z As Boolean = Not String.IsNullOrEmpty(zip)
-        If a AndAlso z Then Return "Y"
-        If z Then Return "Z"
-        If a Then Return "A"
-        Return "B"
-    End Function
-
-    Private Function CardCodeResult(ByVal code As String) As String
-        Return If(String.IsNullOrEmpty(code), "P", "M")
     End Function
 
     ' Approves: a new transaction ID, refundable up to amount when it is a sale.
