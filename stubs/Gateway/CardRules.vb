@@ -1,4 +1,4 @@
-' Card rules shared by the gateway stand-ins (stubs/Gateway, and stubs/PayPal which compiles this file too):
+' Stand-in for the card gateways' rules, shared by stubs/Gateway and stubs/PayPal (which compiles this file too):
 ' a card goes through when its number passes the Luhn check, its expiry month has not passed and the
 ' amount is above zero; the AVS and card-code results follow what was sent.
 Friend Module CardRules

@@ -240,7 +240,7 @@ Namespace com.paypal.soap.api
             {"over", {"10610", "Amount limit exceeded", "The amount is more than the authorization has left to capture."}}}
 
         Private Function FileName() As String
-            Return AppDomain.CurrentDomain.BaseDirectory & "PayPalStandIn.txt"
+            Return IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PayPalStandIn.txt")
         End Function
 
         Private Function Load() As Dictionary(Of String, String())
