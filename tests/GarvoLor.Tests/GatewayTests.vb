@@ -1,7 +1,6 @@
 Imports System.Collections.Generic
 Imports System.Collections.Specialized
 Imports System.Linq
-Imports System.Reflection
 Imports System.Runtime.Serialization.Formatters.Soap
 Imports System.Security.Cryptography
 Imports System.Text.RegularExpressions
@@ -17,10 +16,6 @@ Public Class GatewayTests
 
     Private Shared ReadOnly GoodExpiry As String = Date.Today.AddYears(3).ToString("MMyy")
     Private Shared ReadOnly PastExpiry As String = Date.Today.AddMonths(-1).ToString("MMyy")
-
-    Private Shared Function Ctl(Of T)(ByVal f As Form, ByVal name As String) As T
-        Return CType(f.GetType().GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f), T)
-    End Function
 
     ''' <summary>Writes a stored batch as the card form does: the request fields, SOAP-serialized and encrypted.</summary>
     Private Shared Function Store(ByVal name As String, ByVal ParamArray pairs() As String) As String
@@ -74,10 +69,10 @@ Public Class GatewayTests
     ''' <summary>Selects a stored batch, clicks Process and returns Label1.</summary>
     Private Shared Function Process(ByVal ppd As ProcessBatchPayments, ByVal name As String) As String
         Ui.Run(Sub()
-                   Ctl(Of ListBox)(ppd, "ListBox1").SelectedItem = name
-                   Ctl(Of Button)(ppd, "ProcessButton").PerformClick()
+                   ppd.ListBox1.SelectedItem = name
+                   ppd.ProcessButton.PerformClick()
                End Sub)
-        Return Ctl(Of Label)(ppd, "Label1").Text
+        Return ppd.Label1.Text
     End Function
 
     Private Shared Function LogEntries() As XmlNodeList
@@ -91,10 +86,10 @@ Public Class GatewayTests
         Dim ppd As ProcessBatchPayments = Open(provider)
         Try
             Assert.True(main.trialApplicationState)
-            Assert.True(Ctl(Of Button)(main, "ProcessPaymentBtn").Enabled)
-            Assert.Contains(name, Ctl(Of ListBox)(ppd, "ListBox1").Items.Cast(Of String)())
+            Assert.True(main.ProcessPaymentBtn.Enabled)
+            Assert.Contains(name, ppd.ListBox1.Items.Cast(Of String)())
             Dim label As String = Process(ppd, name)
-            Assert.Contains("Ann Lee", Ctl(Of TextBox)(ppd, "TextBox1").Text)
+            Assert.Contains("Ann Lee", ppd.TextBox1.Text)
             Dim m As Match = Regex.Match(label, "^AuthCode: ([A-Z0-9]{6}) TransID: (\d{6,})$")
             Assert.True(m.Success, label)
             Dim entry As XmlNode = LogEntries().Item(0)
@@ -103,10 +98,10 @@ Public Class GatewayTests
             Assert.Equal(m.Groups(2).Value, entry("TransID").InnerText)
             Assert.True(File.Exists(AppDir() & name), "a trial keeps the batch")
 
-            Ui.Run(Sub() Ctl(Of Button)(ppd, "DeleteButton").PerformClick())
+            Ui.Run(Sub() ppd.DeleteButton.PerformClick())
             Assert.False(File.Exists(AppDir() & name))
-            Assert.Empty(Ctl(Of ListBox)(ppd, "ListBox1").Items)
-            Assert.False(Ctl(Of Button)(main, "ProcessPaymentBtn").Enabled)
+            Assert.Empty(ppd.ListBox1.Items)
+            Assert.False(main.ProcessPaymentBtn.Enabled)
         Finally
             Close(ppd)
         End Try
