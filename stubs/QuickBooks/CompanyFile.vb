@@ -78,6 +78,7 @@ Namespace QuickBooksStandIn
                 Throw New COMException("QuickBooks found an error when parsing the provided XML text stream. " & ex.Message, -2147220480)
             End Try
             Dim rs As New XmlDocument
+            Dim events As List(Of XmlElement)
             SyncLock fileLock
                 TakeInboxLocked()
                 Load()
@@ -95,8 +96,9 @@ Namespace QuickBooksStandIn
                     If stopOnError And r.GetAttribute("statusSeverity") = "Error" Then Exit For
                 Next
                 If changed Then Save()
+                events = TakeEvents()
             End SyncLock
-            DeliverEvents()
+            DeliverEvents(events)
             Return rs.OuterXml
         End Function
 
@@ -490,10 +492,12 @@ Namespace QuickBooksStandIn
 
         ''' <summary>Takes every transaction dropped into the inbox into the company data.</summary>
         Public Sub TakeInbox()
+            Dim events As List(Of XmlElement)
             SyncLock fileLock
                 TakeInboxLocked()
+                events = TakeEvents()
             End SyncLock
-            DeliverEvents()
+            DeliverEvents(events)
         End Sub
 
         Private Sub TakeInboxLocked()
@@ -599,10 +603,15 @@ Namespace QuickBooksStandIn
             Next
         End Sub
 
-        ''' <summary>Calls each subscriber the way QuickBooks calls a COM callback: CreateObject(ProgID).inform(eventXML).</summary>
-        Private Sub DeliverEvents()
+        ''' <summary>The events noted so far (taken under the lock, told after it).</summary>
+        Private Function TakeEvents() As List(Of XmlElement)
             Dim events As List(Of XmlElement) = pendingEvents
             pendingEvents = New List(Of XmlElement)
+            Return events
+        End Function
+
+        ''' <summary>Calls each subscriber the way QuickBooks calls a COM callback: CreateObject(ProgID).inform(eventXML).</summary>
+        Private Shared Sub DeliverEvents(ByVal events As List(Of XmlElement))
             For Each e As XmlElement In events
                 Dim progID As String = e.GetAttribute("ProgID")
                 e.RemoveAttribute("ProgID")
