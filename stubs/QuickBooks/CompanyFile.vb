@@ -536,7 +536,7 @@ Namespace QuickBooksStandIn
             If t.Name = "InvoiceRet" AndAlso t.SelectSingleNode("BalanceRemaining") IsNot Nothing Then
                 SetValue(t, "IsPaid", If(Amount(Text(t, "BalanceRemaining")) <= 0, "true", "false"))
             End If
-            If old Is Nothing Or (old IsNot Nothing AndAlso old.Name <> t.Name) Then
+            If old Is Nothing OrElse old.Name <> t.Name Then
                 Stamp(t, "TxnID", NextID(), TimeNow())
                 Root.AppendChild(t)
                 Changed(t, "Add")

@@ -42,7 +42,7 @@ Namespace QuickBooksStandIn
 
         Public Sub OpenConnection(ByVal appID As String, ByVal appName As String)
             connected = True
-            inboxTimer = New Timers.Timer(1000)
+            If inboxTimer Is Nothing Then inboxTimer = New Timers.Timer(1000)
             inboxTimer.Start()
         End Sub
 
