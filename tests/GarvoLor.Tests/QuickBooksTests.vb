@@ -249,4 +249,15 @@ Public Class QuickBooksTests
             main.Close()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub ClosingStopsEventTrackingAndTheConnection()
+        Dim main = StartDesktop("Visa", False)
+        main.Close()
+        Assert.Contains("QuickBooks disconnected. Application Finish", LogText())
+        ' QuickBooks' next callback is no longer queued for the program.
+        Dim handler As Object = CreateObject("QBAMerchantHandler.EventHandler")
+        handler.inform("<QBXML><QBXMLEvents><TxnEvent><TxnEventType>SalesReceipt</TxnEventType></TxnEvent></QBXMLEvents></QBXML>")
+        Assert.Equal("", handler.GetEvent())
+    End Sub
 End Class
