@@ -124,7 +124,7 @@ Public Class CCForm
             FirstNameBox.Text = If(i > 0, fullName.Trim.Substring(0, i), String.Empty)
             LastNameBox.Text = fullName.Trim.Substring(i + 1)
         End If
-        AddressBox.Text = childText(bill, "Addr1")
+        AddressBox.Text = childText(bill, "Addr1|Street") ' Street in a Point of Sale address
         CityBox.Text = childText(bill, "City")
         StateBox.Text = childText(bill, "State")
         ZipBox.Text = childText(bill, "PostalCode")
@@ -292,7 +292,7 @@ Public Class CCForm
         f("Password") = CStr(Settings("HPSPassword"))
         f("TransType") = If(isRefund(), "Return", "Sale")
         If isRefund() Then f("PNRef") = TransIDBox.Text.Trim
-        f("NameOnCard") = (FirstNameBox.Text.Trim & " " & LastNameBox.Text.Trim).Trim
+        f("NameOnCard") = customerName()
         f("CardNum") = CardNumBox.Text.Trim
         f("ExpDate") = expDate()
         f("CVNum") = CardCodeBox.Text.Trim
@@ -374,9 +374,67 @@ Public Class CCForm
         End If
     End Sub
 
+    ''' <summary>
+    ''' PayPal: DoDirectPayment for a sale, DoRefund of the original transaction for a credit memo.
+    ''' The reply is logged as the other providers' are.
+    ''' </summary>
     Private Sub chargePayPal()
-        txFailed("PayPal is not available yet.")
+        Dim pp As New PayPalAPI(CStr(Settings("PayPalUserName")), CStr(Settings("PayPalPassword")), CStr(Settings("PayPalSignature")), CStr(Settings("PayPalServer")))
+        Dim resp As com.paypal.soap.api.AbstractResponseType
+        Dim transid As String
+        Dim avs As String = String.Empty
+        Dim cvv As String = String.Empty
+        If isRefund() Then
+            Dim r As com.paypal.soap.api.RefundTransactionResponseType = pp.DoRefund(TransIDBox.Text.Trim, CSng(amount()))
+            resp = r
+            transid = r.RefundTransactionID
+        Else
+            Dim exp As String = expDate()
+            Dim r As com.paypal.soap.api.DoDirectPaymentResponseType = pp.DoDirectPayment(InvoiceNumBox.Text.Trim, amount(), _
+                LastNameBox.Text.Trim, FirstNameBox.Text.Trim, AddressBox.Text.Trim, String.Empty, CityBox.Text.Trim, StateBox.Text.Trim, ZipBox.Text.Trim, "US", _
+                cardType(CardNumBox.Text.Trim), CardNumBox.Text.Trim, CardCodeBox.Text.Trim, CInt(Val(Mid(exp, 1, 2))), 2000 + CInt(Val(Mid(exp, 3, 2))), _
+                com.paypal.soap.api.PaymentActionCodeType.Sale, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty)
+            resp = r
+            transid = r.TransactionID
+            avs = r.AVSCode
+            cvv = r.CVV2Code
+        End If
+        Dim approved As Boolean = (resp.Ack = com.paypal.soap.api.AckCodeType.Success)
+        Dim v As New NameValueCollection
+        v("Provider") = "PayPal"
+        v("Type") = If(isRefund(), "Refund", "Sale")
+        v("Result") = If(approved, "Approved", "Declined")
+        v("AuthCode") = String.Empty
+        v("TransID") = transid
+        v("AVS") = avs
+        v("CVV") = cvv
+        v("Amount") = amount()
+        v("InvoiceNum") = InvoiceNumBox.Text.Trim
+        v("Customer") = customerName()
+        common.appendLogEntry(DateTime.Now.ToString("yyyyMMdd") & "transactionlog.xml", "Transactions", "Transaction", v)
+        If approved Then
+            txApproved(String.Empty, transid)
+        ElseIf resp.Errors IsNot Nothing AndAlso resp.Errors.Length > 0 Then
+            txFailed("Transaction declined. " & resp.Errors(0).LongMessage & avsCvvText(avs, cvv))
+        Else
+            txFailed("Transaction declined. " & resp.Ack.ToString & avsCvvText(avs, cvv))
+        End If
     End Sub
+
+    ''' <summary>The card type PayPal asks for, from the card number's first digit.</summary>
+    Private Function cardType(ByVal number As String) As String
+        Select Case Mid(number, 1, 1)
+            Case "4" : Return "Visa"
+            Case "5" : Return "MasterCard"
+            Case "6" : Return "Discover"
+            Case "3" : Return "Amex"
+            Case Else : Return String.Empty
+        End Select
+    End Function
+
+    Private Function customerName() As String
+        Return (FirstNameBox.Text.Trim & " " & LastNameBox.Text.Trim).Trim
+    End Function
 
     Private Function avsCvvText(ByVal avs As String, ByVal cvv As String) As String
         Dim s As String = String.Empty
@@ -392,7 +450,7 @@ Public Class CCForm
     Private Sub txApproved(ByVal authcode As String, ByVal transid As String)
         If Not isRefund() Then
             Dim sale As New NameValueCollection
-            sale("Customer") = (FirstNameBox.Text.Trim & " " & LastNameBox.Text.Trim).Trim
+            sale("Customer") = customerName()
             sale("InvoiceNum") = InvoiceNumBox.Text.Trim
             sale("Amount") = amount()
             sale("Provider") = CStr(Settings("PaymentProvider"))

@@ -114,14 +114,14 @@ Public Class CCFormTests
 
             ' A bad number, an expired card and a zero amount are each declined with a reason,
             ' and none of them reaches the sales log.
-            For Each bad As String() In {New String() {"4111111111111112", Future(), "25.00"},
-                                         New String() {"4111111111111111", "0120", "25.00"},
-                                         New String() {"4111111111111111", Future(), "0"}}
+            For Each bad As String() In {New String() {"4111111111111112", Future(), "25.00", "number"},
+                                         New String() {"4111111111111111", "0120", "25.00", "expired"},
+                                         New String() {"4111111111111111", Future(), "0", "amount"}}
                 ccf = Terminal(main)
                 Fill(ccf, bad(0), bad(1), bad(2))
                 Click(ccf.ChargeButton)
                 Assert.StartsWith("Transaction declined. ", ccf.ResultLabel.Text)
-                Assert.True(ccf.ResultLabel.Text.Length > "Transaction declined. ".Length + 5, ccf.ResultLabel.Text)
+                Assert.Contains(bad(3), ccf.ResultLabel.Text.ToLower)
                 Assert.True(ccf.ChargeButton.Enabled)
                 ccf.Close()
             Next
@@ -201,6 +201,162 @@ Public Class CCFormTests
             Assert.Equal(Path.GetFileName(stored(0)), listed)
             Assert.StartsWith("AuthCode: ", result)
             Assert.Equal("Approved", DayLog("transactionlog.xml").SelectSingleNode("//Transaction/Result").InnerText)
+        Finally
+            CloseAll(main)
+        End Try
+    End Sub
+
+    ' ---- QuickBooks (the stand-in in stubs/QuickBooks) ----
+
+    ''' <summary>MainForm connected to the stand-in's sample company (desktop or Point of Sale) and initialized.</summary>
+    Private Shared Function StartQuickBooks(ByVal provider As String, ByVal version As String) As GarvoLor.MainForm
+        Dim main As GarvoLor.MainForm = StartMain(provider)
+        Dim top As New DirectoryInfo(AppDir())
+        Do Until Directory.Exists(Path.Combine(top.FullName, "stubs", "QuickBooks"))
+            top = top.Parent
+        Loop
+        For Each f As String In Directory.GetFiles(Path.Combine(top.FullName, "stubs", "QuickBooks"), "*.xml")
+            File.Copy(f, AppDir() & Path.GetFileName(f), True)
+        Next
+        For Each inbox As String In Directory.GetDirectories(AppDir(), "*Inbox")
+            Directory.Delete(inbox, True)
+        Next
+        Ui.Run(Sub()
+                   main.SelectQBBtn.PerformClick()
+                   main.SelectQBListbox.SelectedItem = version
+                   GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(main.SelectQBListbox, {EventArgs.Empty})
+                   Pump(300)
+                   main.InitBtn.PerformClick()
+                   Pump(300)
+               End Sub)
+        Return main
+    End Function
+
+    ''' <summary>Enters a transaction in QuickBooks (the stand-in's inbox folder).</summary>
+    Private Shared Sub Enter(ByVal inbox As String, ByVal retXml As String)
+        Directory.CreateDirectory(AppDir() & inbox)
+        File.WriteAllText(AppDir() & inbox & "/" & Guid.NewGuid.ToString & ".xml", retXml)
+    End Sub
+
+    ''' <summary>Enters a desktop transaction and waits (at most 10 s) for the card form its event opens.</summary>
+    Private Shared Function EnterAndWait(ByVal retXml As String) As GarvoLor.CCForm
+        Dim before As GarvoLor.CCForm = OpenCCForm()
+        Enter("QBCompanyInbox", retXml)
+        Dim until As Date = Date.Now.AddSeconds(10)
+        While Date.Now < until
+            Ui.Run(Sub() Pump(250))
+            Dim f As GarvoLor.CCForm = OpenCCForm()
+            If f IsNot Nothing AndAlso f IsNot before AndAlso f.Visible Then Return f
+        End While
+        Throw New TimeoutException("No card form opened for " & retXml)
+    End Function
+
+    Private Shared Function Company(ByVal name As String) As XmlDocument
+        Dim d As New XmlDocument
+        d.Load(AppDir() & name)
+        Return d
+    End Function
+
+    Private Shared Function Ext(ByVal txn As XmlNode, ByVal name As String) As String
+        Return txn.SelectSingleNode("DataExtRet[DataExtName='" & name & "']/DataExtValue").InnerText
+    End Function
+
+    ''' <summary>The last approved entry of the day's transaction log: "TransID/AuthCode".</summary>
+    Private Shared Function LastApproved() As String
+        Dim t As XmlNode = DayLog("transactionlog.xml").SelectNodes("//Transaction[Result='Approved']").Cast(Of XmlNode)().Last()
+        Return t("TransID").InnerText & "/" & t("AuthCode").InnerText
+    End Function
+
+    <Theory>
+    <InlineData("Authorize.Net")>
+    <InlineData("HPS")>
+    <InlineData("PayPal")>
+    Public Sub SalesReceiptIsChargedAndACreditMemoRefundedWithTheirCustomFieldsInQuickBooks(ByVal provider As String)
+        Dim main As GarvoLor.MainForm = StartQuickBooks(provider, "Pro, Premier, Enterprise")
+        Try
+            Dim ccf As GarvoLor.CCForm = EnterAndWait("<SalesReceiptRet><CustomerRef><ListID>31-1190000001</ListID><FullName>Ben Carter</FullName></CustomerRef>" &
+                "<RefNumber>3100</RefNumber><PaymentMethodRef><FullName>Visa</FullName></PaymentMethodRef><Memo>Cakes</Memo><TotalAmount>25.00</TotalAmount></SalesReceiptRet>")
+            Assert.Equal("25.00|3100|Ben|Carter|7 Birch Lane|Cakes", String.Join("|", {ccf.AmountBox.Text, ccf.InvoiceNumBox.Text, ccf.FirstNameBox.Text,
+                                                                                      ccf.LastNameBox.Text, ccf.AddressBox.Text, ccf.DescriptionBox.Text}))
+            ' A declined card leaves QuickBooks as it was; the good one writes the custom fields.
+            ccf.CardNumBox.Text = "4111111111111112"
+            ccf.ExpDateBox.Text = Future()
+            Click(ccf.ChargeButton)
+            Assert.StartsWith("Transaction declined. ", ccf.ResultLabel.Text)
+            Assert.Null(Company("QBCompany.xml").SelectSingleNode("//SalesReceiptRet[RefNumber='3100']/DataExtRet"))
+            ccf.CardNumBox.Text = "4111111111111111"
+            Click(ccf.ChargeButton)
+            Assert.Contains("Approved", ccf.ResultLabel.Text)
+            Dim sale() As String = LastApproved().Split("/"c)
+            Dim receipt As XmlNode = Company("QBCompany.xml").SelectSingleNode("//SalesReceiptRet[RefNumber='3100']")
+            Assert.Equal(sale(0) & "/" & sale(1) & "/25.00", Ext(receipt, "Q_Authorization"))
+            Assert.Equal(sale(0), Ext(receipt, "Q_TransID"))
+
+            ' The credit memo is refunded against the sale, whose transaction ID is typed in.
+            ccf = EnterAndWait("<CreditMemoRet><CustomerRef><ListID>31-1190000001</ListID><FullName>Ben Carter</FullName></CustomerRef>" &
+                "<RefNumber>7100</RefNumber><TotalAmount>25.00</TotalAmount></CreditMemoRet>")
+            Assert.Equal("Refund", ccf.ChargeButton.Text)
+            Fill(ccf, "4111111111111111", Future(), "25.00")
+            ccf.TransIDBox.Text = sale(0)
+            Click(ccf.ChargeButton)
+            Assert.Contains("Approved", ccf.ResultLabel.Text)
+            Dim refund As String = LastApproved()
+            Assert.NotEqual(sale(0), refund.Split("/"c)(0))
+            Dim memo As XmlNode = Company("QBCompany.xml").SelectSingleNode("//CreditMemoRet[RefNumber='7100']")
+            Assert.Equal(refund & "/25.00", Ext(memo, "Q_Authorization"))
+            Assert.Single(DayLog("saleslog.xml").SelectNodes("/Sales/Sale"))
+        Finally
+            CloseAll(main)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RecurringBillingInvoiceGetsItsPaymentAndItsSubscription()
+        Dim main As GarvoLor.MainForm = StartQuickBooks("Authorize.Net", "Pro, Premier, Enterprise")
+        Try
+            Dim ccf As GarvoLor.CCForm = EnterAndWait("<InvoiceRet><CustomerRef><ListID>32-1190000001</ListID><FullName>Dana Evans</FullName></CustomerRef>" &
+                "<RefNumber>1100</RefNumber><TermsRef><FullName>Recurring Billing</FullName></TermsRef><Subtotal>60.00</Subtotal><BalanceRemaining>60.00</BalanceRemaining></InvoiceRet>")
+            Assert.True(ccf.RecurringGroup.Visible)
+            Assert.Equal("60.00", ccf.RBAmountBox.Text)
+            ccf.CardNumBox.Text = "4111111111111111"
+            ccf.ExpDateBox.Text = Future()
+            Click(ccf.ChargeButton)
+            Assert.Contains(Messages, Function(m) m.Contains("number of occurrences"))
+            Assert.False(File.Exists(AppDir() & Date.Now.ToString("yyyyMMdd") & "transactionlog.xml"))
+
+            ccf.RBOccurrencesBox.Text = "12"
+            Click(ccf.ChargeButton)
+            Dim transId As String = LastApproved().Split("/"c)(0)
+            Dim data As XmlDocument = Company("QBCompany.xml")
+            Dim invoice As XmlNode = data.SelectSingleNode("//InvoiceRet[RefNumber='1100']")
+            Assert.Equal("0.00", invoice("BalanceRemaining").InnerText)
+            Dim payment As XmlNode = data.SelectSingleNode("//ReceivePaymentRet[AppliedToTxnRet/TxnID='" & invoice("TxnID").InnerText & "']")
+            Assert.Equal("60.00", payment("TotalAmount").InnerText)
+            Assert.Equal(transId, Ext(payment, "Q_TransID"))
+            Dim subscription As String = Ext(invoice, "Q_Authorization")
+            Assert.Contains("subscription ID: " & subscription, ccf.ResultLabel.Text)
+            Assert.Equal("60.00|1|12", Ext(invoice, "Q_RB_Rate") & "|" & Ext(invoice, "Q_RB_Intv") & "|" & Ext(invoice, "Q_RB_Occ"))
+        Finally
+            CloseAll(main)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PointOfSaleReceiptIsChargedAndGetsItsCustomFields()
+        Dim main As GarvoLor.MainForm = StartQuickBooks("HPS", "Point of Sale")
+        Try
+            Enter("QBPOSCompanyInbox", "<SalesReceiptRet><Cashier>Lee</Cashier><CustomerListID>-6002</CustomerListID><SalesReceiptNumber>104</SalesReceiptNumber>" &
+                  "<Total>9.00</Total><TenderCreditCardRet><CardName>Visa</CardName><TenderAmount>9.00</TenderAmount></TenderCreditCardRet></SalesReceiptRet>")
+            Click(main.POSButton)
+            Dim ccf As GarvoLor.CCForm = OpenCCForm()
+            Assert.Equal("9.00|104|Dana|Evans|19 Cedar Court|97301", String.Join("|", {ccf.AmountBox.Text, ccf.InvoiceNumBox.Text, ccf.FirstNameBox.Text,
+                                                                                      ccf.LastNameBox.Text, ccf.AddressBox.Text, ccf.ZipBox.Text}))
+            ccf.CardNumBox.Text = "4111111111111111"
+            ccf.ExpDateBox.Text = Future()
+            Click(ccf.ChargeButton)
+            Dim sale As String = LastApproved()
+            Dim receipt As XmlNode = Company("QBPOSCompany.xml").SelectSingleNode("//SalesReceiptRet[SalesReceiptNumber='104']")
+            Assert.Equal(sale & "/9.00", Ext(receipt, "Q_Authorization"))
         Finally
             CloseAll(main)
         End Try
