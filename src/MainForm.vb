@@ -467,10 +467,10 @@ Public Class MainForm
                                 ' is swallowed, so the form then opens.
                                 Dim appliedtoTxnDataExt As XmlNode = salesReceiptDoc.SelectSingleNode("//DataExtRet[DataExtName='Q_Authorization']")
                                 If Not appliedtoTxnDataExt Is Nothing Then
-                                    ' SelectSingleNode returns the first Amount element in
-                                    ' document order, so this is the first Amount anywhere in the
-                                    ' receipt.
-                                    Dim amountStr As String = salesReceiptDoc.SelectSingleNode("//Amount").InnerText
+                                    ' TotalAmount, the amount that updateTransactionField writes
+                                    ' at the end of Q_Authorization (a line's Amount differs once
+                                    ' there is tax or a second line).
+                                    Dim amountStr As String = salesReceiptDoc.SelectSingleNode("//TotalAmount").InnerText
                                     If appliedtoTxnDataExt.InnerText.EndsWith(amountStr) Then
                                         writeCommentToCurrentLog("Duplicate: Amount did not change " & appliedtoTxnDataExt.InnerText & " " & amountStr)
                                         Exit Sub

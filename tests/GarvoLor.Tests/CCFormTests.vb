@@ -238,17 +238,22 @@ Public Class CCFormTests
         File.WriteAllText(AppDir() & inbox & "/" & Guid.NewGuid.ToString & ".xml", retXml)
     End Sub
 
-    ''' <summary>Enters a desktop transaction and waits (at most 10 s) for the card form its event opens.</summary>
-    Private Shared Function EnterAndWait(ByVal retXml As String) As GarvoLor.CCForm
-        Dim before As GarvoLor.CCForm = OpenCCForm()
-        Enter("QBCompanyInbox", retXml)
+    ''' <summary>Lets the program run until done() holds (at most 10 s).</summary>
+    Private Shared Function WaitFor(ByVal done As Func(Of Boolean)) As Boolean
         Dim until As Date = Date.Now.AddSeconds(10)
         While Date.Now < until
             Ui.Run(Sub() Pump(250))
-            Dim f As GarvoLor.CCForm = OpenCCForm()
-            If f IsNot Nothing AndAlso f IsNot before AndAlso f.Visible Then Return f
+            If done() Then Return True
         End While
-        Throw New TimeoutException("No card form opened for " & retXml)
+        Return False
+    End Function
+
+    ''' <summary>Enters a desktop transaction and waits for the card form its event opens.</summary>
+    Private Shared Function EnterAndWait(ByVal retXml As String) As GarvoLor.CCForm
+        Dim before As GarvoLor.CCForm = OpenCCForm()
+        Enter("QBCompanyInbox", retXml)
+        Assert.True(WaitFor(Function() OpenCCForm() IsNot Nothing AndAlso OpenCCForm() IsNot before AndAlso OpenCCForm().Visible), "No card form opened for " & retXml)
+        Return OpenCCForm()
     End Function
 
     Private Shared Function Company(ByVal name As String) As XmlDocument
@@ -305,6 +310,34 @@ Public Class CCFormTests
             Dim memo As XmlNode = Company("QBCompany.xml").SelectSingleNode("//CreditMemoRet[RefNumber='7100']")
             Assert.Equal(refund & "/25.00", Ext(memo, "Q_Authorization"))
             Assert.Single(DayLog("saleslog.xml").SelectNodes("/Sales/Sale"))
+        Finally
+            CloseAll(main)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A receipt with tax, charged once, is not offered again when it is edited later in QuickBooks:
+    ''' MainForm compares Q_Authorization with its TotalAmount, not with a line's Amount.
+    ''' </summary>
+    <Fact>
+    Public Sub AChargedReceiptEditedLaterIsNotOfferedAgain()
+        Dim main As GarvoLor.MainForm = StartQuickBooks("Authorize.Net", "Pro, Premier, Enterprise")
+        Try
+            Dim receipt As String = "<SalesReceiptRet>{0}<CustomerRef><ListID>31-1190000001</ListID></CustomerRef><RefNumber>3110</RefNumber>" &
+                "<PaymentMethodRef><FullName>Visa</FullName></PaymentMethodRef><Memo>{1}</Memo><Subtotal>30.00</Subtotal><SalesTaxTotal>2.40</SalesTaxTotal>" &
+                "<TotalAmount>32.40</TotalAmount><SalesReceiptLineRet><TxnLineID>1</TxnLineID><Desc>Bread</Desc><Amount>30.00</Amount></SalesReceiptLineRet></SalesReceiptRet>"
+            Dim ccf As GarvoLor.CCForm = EnterAndWait(String.Format(receipt, "", "Bread"))
+            Fill(ccf, "4111111111111111", Future(), "32.40")
+            Click(ccf.ChargeButton)
+            ccf.Close()
+            ' The 15 s in which MainForm drops every event of the transaction just charged run out.
+            main.ResetTimer.Interval = 50
+            Ui.Run(Sub() Pump(300))
+            Dim txnId As String = Company("QBCompany.xml").SelectSingleNode("//SalesReceiptRet[RefNumber='3110']/TxnID").InnerText
+            Enter("QBCompanyInbox", String.Format(receipt, "<TxnID>" & txnId & "</TxnID>", "Bread, picked up"))
+            Dim log As String = AppDir() & Date.Now.ToString("yyyyMMdd") & "commonlog.txt"
+            Assert.True(WaitFor(Function() File.ReadAllText(log).Contains("Duplicate: Amount did not change")))
+            Assert.Null(OpenCCForm())
         Finally
             CloseAll(main)
         End Try
