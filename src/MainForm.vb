@@ -925,6 +925,7 @@ Public Class MainForm
         result = sd.ShowDialog()
         If result = DialogResult.OK Then
             Settings = sd.settings
+            checkBatchPayments()
         End If
         ManualPaymentBtn.Enabled = True
 
