@@ -409,7 +409,7 @@ Partial Class Settings
         Me.MinimizeBox = False
         Me.Name = "Settings"
         Me.ShowInTaskbar = False
-        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Me.Text = "Settings"
         Me.QuickBooksGroup.ResumeLayout(False)
         Me.QuickBooksGroup.PerformLayout()

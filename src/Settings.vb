@@ -44,6 +44,7 @@ Public Class Settings
         Next
         paymentAllowedList.Visible = paymentAllowedList.Items.Count > 0
         paymentAllowedBox.Visible = Not paymentAllowedList.Visible
+        If paymentAllowedList.Visible Then paymentAllowedLabel.Text = "Payment methods to charge"
 
         PaymentProviderBox.SelectedIndex = PaymentProviderBox.Items.IndexOf(stored("PaymentProvider"))
         For Each key As String In textKeys
@@ -106,8 +107,8 @@ Public Class Settings
         Dim sf As New SoapFormatter
         sf.Serialize(ms, settings)
         Dim crytographer As New Cryptographer(New System.Security.Cryptography.RijndaelManaged)
-        My.Computer.FileSystem.WriteAllText(getAppDirectory() & "QBAMSettings.dat", _
-            crytographer.Encrypt(System.Text.Encoding.UTF8.GetString(ms.ToArray())), False)
+        IO.File.WriteAllText(getAppDirectory() & "QBAMSettings.dat", _
+            crytographer.Encrypt(System.Text.Encoding.UTF8.GetString(ms.ToArray())))
         DialogResult = DialogResult.OK
     End Sub
 
