@@ -461,11 +461,17 @@ Public Class CCForm
         ChargeButton.Enabled = False
         StoreButton.Enabled = False
         If txDoc IsNot Nothing AndAlso eventOP <> "MANUAL" Then
-            If txtype = "Invoice" Then
-                myparent.qbAccess.createReceivePaymentForInvoice(txDoc, amount(), authcode, transid, txtype, eventOP)
-            Else
-                myparent.qbAccess.updateTransactionField(txDoc, authcode, transid, txtype, eventOP)
-            End If
+            ' The card is charged whatever QuickBooks answers; a failed update is told, not a failed charge.
+            Try
+                If txtype = "Invoice" Then
+                    myparent.qbAccess.createReceivePaymentForInvoice(txDoc, amount(), authcode, transid, txtype, eventOP)
+                Else
+                    myparent.qbAccess.updateTransactionField(txDoc, authcode, transid, txtype, eventOP)
+                End If
+            Catch ex As Exception
+                ResultLabel.Text &= vbCrLf & "QuickBooks was not updated: " & ex.Message
+                RaiseEvent ccfMessage("QuickBooks not updated " & txtype & " " & InvoiceNumBox.Text & ": " & ex.Message)
+            End Try
         End If
         If recurring Then createSubscription()
         RaiseEvent ccfMessage("Transaction approved " & txtype & " " & InvoiceNumBox.Text & " AuthCode: " & authcode & " TransID: " & transid)
