@@ -319,7 +319,7 @@ Public Class ProcessBatchPayments
 
             For Each key In objInf
                 value = objInf.Item(key)
-                responseStr = responseStr & key & "=" & value & "&"
+                responseStr = responseStr & key & "=" & HttpUtility.UrlEncode(value) & "&"
             Next
             responseStr = responseStr.Substring(0, responseStr.Length - 1)
 

@@ -184,6 +184,7 @@ Public Class CCFormTests
             Assert.False(main.ProcessPaymentBtn.Enabled)
             Dim ccf As GarvoLor.CCForm = Terminal(main)
             Fill(ccf, "4111111111111111", Future(), "30.00")
+            ccf.DescriptionBox.Text = "Bread & Butter"
             Click(ccf.StoreButton)
             Dim stored() As String = Directory.GetFiles(AppDir(), prefix & "*")
             Assert.Single(stored)
@@ -201,6 +202,8 @@ Public Class CCFormTests
             Assert.Equal(Path.GetFileName(stored(0)), listed)
             Assert.StartsWith("AuthCode: ", result)
             Assert.Equal("Approved", DayLog("transactionlog.xml").SelectSingleNode("//Transaction/Result").InnerText)
+            ' The stored fields reach the gateway whole (Authorize.Net's reply repeats the description).
+            If provider = "Authorize.Net" Then Assert.Contains("|Bread & Butter|", File.ReadAllText(AppDir() & Date.Now.ToString("yyyyMMdd") & "authorize.txt"))
         Finally
             CloseAll(main)
         End Try
