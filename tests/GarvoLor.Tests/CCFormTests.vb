@@ -31,11 +31,7 @@ Public Class CCFormTests
         s("txAllowed") = "SalesReceipt,ReceivePayment,CreditMemo,Invoice"
         s("paymentAllowed") = "Visa,MasterCard"
         SaveSettings(s)
-        Dim main As New GarvoLor.MainForm
-        Ui.Run(Sub()
-                   main.Show()
-                   Pump(200)
-               End Sub)
+        Dim main As GarvoLor.MainForm = OpenMain()
         Return main
     End Function
 

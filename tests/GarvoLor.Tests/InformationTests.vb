@@ -2,8 +2,7 @@ Public Class InformationTests
     Private Function StartMain() As GarvoLor.MainForm
         CleanAppDir()
         SaveSettings(New Collections.Specialized.ListDictionary)
-        Dim main As New GarvoLor.MainForm
-        Ui.Run(Sub() main.Show())
+        Dim main As GarvoLor.MainForm = OpenMain()
         Return main
     End Function
 

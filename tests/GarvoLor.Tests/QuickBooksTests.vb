@@ -29,8 +29,7 @@ Public Class QuickBooksTests
         s("paymentAllowed") = paymentAllowed
         s("PaymentProvider") = "Authorize.Net"
         SaveSettings(s)
-        Dim main As New GarvoLor.MainForm
-        Ui.Run(Sub() main.Show())
+        Dim main As GarvoLor.MainForm = OpenMain()
         Return main
     End Function
 

@@ -7,11 +7,7 @@ Public Class ReportTests
     Private Function StartMain() As GarvoLor.MainForm
         CleanAppDir()
         Ui.SaveSettings(New ListDictionary)
-        Dim main As New GarvoLor.MainForm
-        Ui.Run(Sub()
-                   main.Show()
-                   Pump(200)
-               End Sub)
+        Dim main As GarvoLor.MainForm = OpenMain()
         Return main
     End Function
 

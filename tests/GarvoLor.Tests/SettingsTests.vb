@@ -13,15 +13,6 @@ Public Class SettingsTests
         Return String.Join(",", items.Cast(Of Object))
     End Function
 
-    Private Shared Function Start() As GarvoLor.MainForm
-        Dim main As New GarvoLor.MainForm
-        Ui.Run(Sub()
-                   main.Show()
-                   Pump(200)
-               End Sub)
-        Return main
-    End Function
-
     ''' <summary>Clicks Settings; fill gets the dialog once no message box of its loading is open.</summary>
     Private Shared Sub OpenSettings(ByVal main As GarvoLor.MainForm, ByVal fill As Action(Of Form))
         Dim ready As Action(Of Form) = Nothing
@@ -40,7 +31,7 @@ Public Class SettingsTests
     Public Sub OkStoresTheTypedValuesWhichTheRestartedProgramShowsAndActsOn()
         CleanAppDir()
         File.WriteAllText(AppDir() & "ANETSTORE1.soap", "")
-        Dim main As GarvoLor.MainForm = Start()
+        Dim main As GarvoLor.MainForm = OpenMain()
         Dim main2 As GarvoLor.MainForm = Nothing
         Try
             Assert.False(main.ProcessPaymentBtn.Enabled)
@@ -69,7 +60,7 @@ Public Class SettingsTests
                 dir = dir.Parent
             End While
             File.Copy(Path.Combine(dir.FullName, "stubs", "QuickBooks", "QBCompany.xml"), AppDir() & "QBCompany.xml", True)
-            main2 = Start()
+            main2 = OpenMain()
             Assert.Equal("QBD", main2.qbType)
             Assert.True(main2.InitBtn.Enabled)
             Assert.True(main2.ProcessPaymentBtn.Enabled)
@@ -105,7 +96,7 @@ Public Class SettingsTests
         File.WriteAllText(AppDir() & "ANETSTORE1.soap", "")
         Ui.SaveSettings(New Collections.Specialized.ListDictionary From {{"PaymentProvider", "PayPal"}, {"AuthNetLogin", "old"}})
         Dim before As String = File.ReadAllText(AppDir() & "QBAMSettings.dat")
-        Dim main As GarvoLor.MainForm = Start()
+        Dim main As GarvoLor.MainForm = OpenMain()
         Try
             Dim kept = main.Settings
             Dim login As String = Nothing
@@ -128,7 +119,7 @@ Public Class SettingsTests
     Public Sub ATrialKeepsTestRequestsOn()
         CleanAppDir()
         Ui.SaveSettings(New Collections.Specialized.ListDictionary From {{"TestCheck", False}})
-        Dim main As GarvoLor.MainForm = Start()
+        Dim main As GarvoLor.MainForm = OpenMain()
         Try
             Assert.True(main.trialApplicationState)
             Dim box As CheckBox = Nothing
@@ -148,7 +139,7 @@ Public Class SettingsTests
     Public Sub WithoutQuickBooksItsFieldsAreHiddenAndEveryKeyIsStored()
         CleanAppDir()
         Ui.SaveSettings(New Collections.Specialized.ListDictionary From {{"txAllowed", "Invoice"}, {"paymentAllowed", "Cash"}})
-        Dim main As GarvoLor.MainForm = Start()
+        Dim main As GarvoLor.MainForm = OpenMain()
         Try
             main.vtApplication("VT001")
             Dim hidden As Boolean = False

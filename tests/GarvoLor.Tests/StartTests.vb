@@ -2,11 +2,7 @@ Public Class StartTests
     <Fact>
     Public Sub FirstStartIsATrialThatAsksForSettingsAndLogsTheLogin()
         CleanAppDir()
-        Dim main As New GarvoLor.MainForm
-        Ui.Run(Sub()
-                   main.Show()
-                   Pump(200)
-               End Sub)
+        Dim main As GarvoLor.MainForm = OpenMain()
         Try
             Assert.EndsWith(" (Trial)", main.Text)
             Assert.Contains(Messages, Function(m) m.Contains("Please create your settings"))
@@ -21,8 +17,7 @@ Public Class StartTests
     Public Sub MinimizedLeavesTheTaskbarAndTheTrayIconRestoresIt()
         CleanAppDir()
         SaveSettings(New Collections.Specialized.ListDictionary)
-        Dim main As New GarvoLor.MainForm
-        Ui.Run(Sub() main.Show())
+        Dim main As GarvoLor.MainForm = OpenMain()
         Try
             main.WindowState = FormWindowState.Minimized
             Pump(300)

@@ -84,4 +84,14 @@ Public Module Ui
         Dim c As New GarvoLor.Cryptographer(New Security.Cryptography.RijndaelManaged)
         File.WriteAllText(AppDir() & "QBAMSettings.dat", c.Encrypt(Text.Encoding.UTF8.GetString(ms.ToArray())))
     End Sub
+
+    ''' <summary>Starts the program's main window, as the start command does.</summary>
+    Public Function OpenMain() As GarvoLor.MainForm
+        Dim main As New GarvoLor.MainForm
+        Run(Sub()
+                main.Show()
+                Pump(200)
+            End Sub)
+        Return main
+    End Function
 End Module
