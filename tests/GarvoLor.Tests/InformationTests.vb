@@ -7,7 +7,7 @@ Public Class InformationTests
     End Function
 
     <Fact>
-    Public Sub RegisterIsRefusedByTheLicenceServerAndStaysTrial()
+    Public Sub RegisterAndUnregisterAreRefusedByTheLicenceServerAndStayTrial()
         Dim main = StartMain()
         Try
             ' A key of the right form that has not expired: the licence server is asked, and cannot
@@ -22,6 +22,18 @@ Public Class InformationTests
             Assert.Contains(Messages, Function(m) m.StartsWith("EXCEPTION Cannot connect"))
             Assert.EndsWith(" (Trial)", main.Text)
             Assert.Equal("", main.pSec.regKey)
+
+            ' Un-Register asks for the key, and the licence server refuses that too.
+            Messages.Clear()
+            Ui.OnDialog = Sub(f)
+                              For Each c As Control In f.Controls
+                                  If TypeOf c Is TextBox Then c.Text = "T01-ABC7-" & Hex(minutes)
+                              Next
+                              f.AcceptButton.PerformClick()
+                          End Sub
+            Ui.Run(Sub() main.MenuItem6.PerformClick())
+            Assert.Contains(Messages, Function(m) m.StartsWith("EXCEPTION Cannot connect"))
+            Assert.EndsWith(" (Trial)", main.Text)
         Finally
             main.Close()
         End Try
@@ -46,6 +58,20 @@ Public Class InformationTests
             support.Text1.Text = "The card form does not open."
             Ui.Run(Sub() support.Send_Button.PerformClick())
             Assert.False(support.Visible)
+        Finally
+            main.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub HelpOpensTheGuideBesideTheProgram()
+        Dim main = StartMain()
+        Try
+            ' The start command runs the program in its own folder, where Help finds the guide.
+            Directory.SetCurrentDirectory(AppDir())
+            Ui.Run(Sub() main.HelpBtn.PerformClick())
+            Dim guide As Byte() = File.ReadAllBytes("QMerchant_2_Guide.pdf")
+            Assert.Equal("%PDF", Text.Encoding.ASCII.GetString(guide, 0, 4))
         Finally
             main.Close()
         End Try
