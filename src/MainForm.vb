@@ -51,7 +51,15 @@ Public Class MainForm
         NotifyIcon1.Dispose()
 
     End Sub
+    ''' <summary>
+    ''' Set by the first Load. Under Mono every change of ShowInTaskbar re-creates the window and
+    ''' raises Load again (Windows raises it once), so the start-up runs only once per start.
+    ''' </summary>
+    Dim startedUp As Boolean
+
     Private Sub MainForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        If startedUp Then Exit Sub
+        startedUp = True
         BackColor = Color.FromName(My.Resources.Main_BackColor)
         Text = My.Resources.QBAM
 
@@ -208,6 +216,7 @@ Public Class MainForm
                     writeCommentToCurrentLog(My.Resources.InvalidQuickBooksVersion)
                 Else
                     MenuItem8.Visible = True
+                    MenuItem8.Enabled = True
                     qbFoundAndOK()
                     POSButton.Enabled = True
                 End If

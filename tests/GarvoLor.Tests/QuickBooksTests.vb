@@ -197,12 +197,36 @@ Public Class QuickBooksTests
     End Sub
 
     <Fact>
+    Public Sub MinimizedToTheTrayAndRestoredTheConnectionKeepsItsButtonsAndLogsInOnce()
+        Dim main = StartMain("SalesReceipt", "Visa")
+        Try
+            SelectQB(main, "Point of Sale")
+            main.WindowState = FormWindowState.Minimized
+            Pump(300)
+            Assert.False(main.ShowInTaskbar)
+            ' The tray icon's double-click, as the icon raises it.
+            Dim raise = GetType(NotifyIcon).GetMethod("OnDoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic)
+            raise.Invoke(main.NotifyIcon1, New Object() {EventArgs.Empty})
+            Pump(300)
+            Assert.Equal(FormWindowState.Normal, main.WindowState)
+            Assert.True(main.ShowInTaskbar)
+            Assert.True(main.POSButton.Enabled)
+            Assert.True(main.SubscribeMenu.Enabled)
+            Assert.False(main.SelectQBBtn.Enabled)
+            Assert.Single(Text.RegularExpressions.Regex.Matches(LogText(), "Login: "))
+        Finally
+            main.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PointOfSaleConnectsAndShowsAReceiptByRefNumberAndTheLatestCardReceipt()
         Dim main = StartMain("SalesReceipt", "Visa")
         Try
             SelectQB(main, "Point of Sale")
             Assert.Equal("QBPOSV7.0R3.1", main.qbAccess.QBInfo)
             Assert.True(main.POSButton.Enabled)
+            Assert.True(main.MenuItem8.Enabled)
             Assert.True(main.MenuItem18.Visible)
 
             Ui.OnDialog = Sub(f)
