@@ -167,7 +167,8 @@ Public Class MainForm
 
 
         ' A fresh qbAccess is built on every call, and its WithEvents QBEvent binding moves to the
-        ' new instance.
+        ' new instance; the former one's connection and retry are closed first.
+        If Not qbAccess Is Nothing Then qbAccess.closeConnection("New connection")
         qbAccess = New qbAccessViaQBxml(qbType)
         If qbType = "QBD" Then
             Try
@@ -468,11 +469,11 @@ Public Class MainForm
                                 Exit Sub
                             End If
                             Try
-                                ' The Q_Authorization data extension is compared by its ending
-                                ' only. If its whole InnerText ends with the receipt's amount
-                                ' text, the sale counts as already charged at that amount and is
-                                ' skipped. For example "...25.00" with Amount "25.00" is skipped,
-                                ' while Amount "30.00" opens the form. Any error inside this Try
+                                ' The Q_Authorization data extension (transID/authcode/amount) is
+                                ' compared by its last part. If it ends with "/" and the receipt's
+                                ' amount text, the sale counts as already charged at that amount and
+                                ' is skipped. For example ".../25.00" with amount "25.00" is skipped,
+                                ' while "30.00" or "5.00" opens the form. Any error inside this Try
                                 ' is swallowed, so the form then opens.
                                 Dim appliedtoTxnDataExt As XmlNode = salesReceiptDoc.SelectSingleNode("//DataExtRet[DataExtName='Q_Authorization']")
                                 If Not appliedtoTxnDataExt Is Nothing Then
@@ -480,7 +481,7 @@ Public Class MainForm
                                     ' at the end of Q_Authorization (a line's Amount differs once
                                     ' there is tax or a second line).
                                     Dim amountStr As String = salesReceiptDoc.SelectSingleNode("//TotalAmount").InnerText
-                                    If appliedtoTxnDataExt.InnerText.EndsWith(amountStr) Then
+                                    If appliedtoTxnDataExt.InnerText.EndsWith("/" & amountStr) Then
                                         writeCommentToCurrentLog("Duplicate: Amount did not change " & appliedtoTxnDataExt.InnerText & " " & amountStr)
                                         Exit Sub
                                     End If
@@ -500,7 +501,8 @@ Public Class MainForm
                             ccf.initSalesReceipt(salesReceiptDoc, customerDoc)
 
                         Catch ex As Exception
-                            'Unable to load the event!
+                            writeCommentToCurrentLog("Unable to load the event! " & ex.Message)
+                            Exit Sub
                         End Try
 
                     Case "ReceivePayment"
@@ -552,7 +554,7 @@ Public Class MainForm
                                 Dim appliedtoTxnDataExt As XmlNode = rpDoc.SelectSingleNode("//DataExtRet[DataExtName='Q_Authorization']")
                                 If Not appliedtoTxnDataExt Is Nothing Then
                                     Dim amountStr As String = rpDoc.SelectSingleNode("//TotalAmount").InnerText
-                                    If appliedtoTxnDataExt.InnerText.EndsWith(amountStr) Then
+                                    If appliedtoTxnDataExt.InnerText.EndsWith("/" & amountStr) Then
                                         writeCommentToCurrentLog("Duplicate: Amount did not change " & appliedtoTxnDataExt.InnerText & " " & amountStr)
                                         Exit Sub
                                     End If
@@ -570,7 +572,8 @@ Public Class MainForm
                             ccf.initPayment(rpDoc, customerDoc)
 
                         Catch ex As Exception
-                            'Unable to load the event!
+                            writeCommentToCurrentLog("Unable to load the event! " & ex.Message)
+                            Exit Sub
                         End Try
 
                     Case "CreditMemo"
@@ -585,7 +588,7 @@ Public Class MainForm
                                 Dim appliedtoTxnDataExt As XmlNode = cmDoc.SelectSingleNode("//DataExtRet[DataExtName='Q_Authorization']")
                                 If Not appliedtoTxnDataExt Is Nothing Then
                                     Dim amountStr As String = cmDoc.SelectSingleNode("//TotalAmount").InnerText
-                                    If appliedtoTxnDataExt.InnerText.EndsWith(amountStr) Then
+                                    If appliedtoTxnDataExt.InnerText.EndsWith("/" & amountStr) Then
                                         writeCommentToCurrentLog("Duplicate: Amount did not change " & appliedtoTxnDataExt.InnerText & " " & amountStr)
                                         Exit Sub
                                     End If
@@ -601,7 +604,8 @@ Public Class MainForm
                             ccf.initCreditMemo(cmDoc, customerDoc)
 
                         Catch ex As Exception
-                            'Unable to load the event!
+                            writeCommentToCurrentLog("Unable to load the event! " & ex.Message)
+                            Exit Sub
                         End Try
 
                     ' Invoices with BalanceRemaining at or below zero are ignored. An invoice with
@@ -641,15 +645,15 @@ Public Class MainForm
                                 ccf.enableRecurringBilling()
                             End If
                         Catch ex As Exception
-                            'Unable to load the event!
+                            writeCommentToCurrentLog("Unable to load the event! " & ex.Message)
+                            Exit Sub
                         End Try
 
                     Case Else
                         Exit Sub
                 End Select
-                ' This is reached only when the case did not Exit Sub. Exceptions caught inside a
-                ' case still get here, so a transaction that failed to load is also recorded as
-                ' the last handled TxnID.
+                ' This is reached only when the case did not Exit Sub; a transaction that failed to
+                ' load is logged and not recorded as the last handled TxnID.
                 lastQBTxID = qbTxId
 
 
@@ -749,7 +753,7 @@ Public Class MainForm
         ' With "select invoice" in txAllowed, SRDoc is replaced by the invoice query, and the
         ' second list comes from that. Otherwise the unpaid invoices are read a second time from
         ' the same transaction result.
-        If myTxAllowed.ToLower.Contains("select invoice") Then
+        If Not myTxAllowed Is Nothing AndAlso myTxAllowed.ToLower.Contains("select invoice") Then
             SRDoc = qbAccess.queryInvoices()
         End If
         Dim txNodeList2 As XmlNodeList = SRDoc.SelectNodes("//InvoiceRet[IsPaid='false']")
@@ -946,8 +950,8 @@ Public Class MainForm
     ''' <summary>
     ''' Settings come from QBAMSettings.dat in the application directory. The file is decrypted with
     ''' a Rijndael-based Cryptographer, then SOAP-deserialized into a ListDictionary. A missing file
-    ''' yields an empty dictionary. A failed deserialization is swallowed and leaves Settings
-    ''' unchanged, which at startup is Nothing.
+    ''' yields an empty dictionary, and so does a file that cannot be decrypted or deserialized;
+    ''' both ask for the settings.
     ''' </summary>
     Private Sub loadSettings()
         If Not My.Computer.FileSystem.FileExists(getAppDirectory() & "QBAMSettings.dat") Then
@@ -960,14 +964,15 @@ Public Class MainForm
             Dim crytographer As New Cryptographer(New System.Security.Cryptography.RijndaelManaged)
             Dim strDecryptedSettings As String
             Dim strFileContents As String
-            strFileContents = My.Computer.FileSystem.ReadAllText(getAppDirectory() & "QBAMSettings.dat")
-            strDecryptedSettings = crytographer.Decrypt(strFileContents)
-            Dim mstr As New IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes(strDecryptedSettings))
-
             Try
+                strFileContents = My.Computer.FileSystem.ReadAllText(getAppDirectory() & "QBAMSettings.dat")
+                strDecryptedSettings = crytographer.Decrypt(strFileContents)
+                Dim mstr As New IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes(strDecryptedSettings))
+
                 Settings = DirectCast(sf.Deserialize(mstr), System.Collections.Specialized.ListDictionary)
             Catch ex As Exception
-
+                Settings = New Collections.Specialized.ListDictionary
+                MsgBox(My.Resources.PleaseCreateYourSettingsUnderToolsSettings)
             End Try
         End If
     End Sub

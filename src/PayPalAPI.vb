@@ -18,6 +18,11 @@ Public Class PayPalAPI
     Public Function DoRefund(ByVal txID As String, ByVal amount As Single) As com.paypal.soap.api.RefundTransactionResponseType
         Dim refund As com.paypal.soap.api.RefundTransactionRequestType = New com.paypal.soap.api.RefundTransactionRequestType
         refund.TransactionID = txID
+        refund.RefundType = com.paypal.soap.api.RefundType.Partial
+        refund.RefundTypeSpecified = True
+        refund.Amount = New com.paypal.soap.api.BasicAmountType
+        refund.Amount.Value = amount.ToString("0.00", Globalization.CultureInfo.InvariantCulture)
+        refund.Amount.currencyID = com.paypal.soap.api.CurrencyCodeType.USD
         refund.Version = "2.0"
         Dim invoiceReq As com.paypal.soap.api.RefundTransactionReq = New com.paypal.soap.api.RefundTransactionReq
         invoiceReq.RefundTransactionRequest = refund
@@ -30,7 +35,7 @@ Public Class PayPalAPI
         Dim capture As com.paypal.soap.api.DoCaptureRequestType = New com.paypal.soap.api.DoCaptureRequestType
         capture.AuthorizationID = authCode
         capture.Amount = New com.paypal.soap.api.BasicAmountType
-        capture.Amount.Value = CStr(amount)
+        capture.Amount.Value = amount.ToString("0.00", Globalization.CultureInfo.InvariantCulture)
         capture.Amount.currencyID = com.paypal.soap.api.CurrencyCodeType.USD
         capture.CompleteType = com.paypal.soap.api.CompleteCodeType.Complete
         capture.Version = "2.0"
@@ -85,14 +90,14 @@ Public Class PayPalAPI
         req.DoDirectPaymentRequestDetails.CreditCard.CardOwner.Payer = ""
         req.DoDirectPaymentRequestDetails.CreditCard.CardOwner.PayerID = ""
         req.DoDirectPaymentRequestDetails.CreditCard.CardOwner.PayerStatus = com.paypal.soap.api.PayPalUserStatusCodeType.unverified
-        req.DoDirectPaymentRequestDetails.CreditCard.CardOwner.PayerCountry = com.paypal.soap.api.CountryCodeType.US
+        req.DoDirectPaymentRequestDetails.CreditCard.CardOwner.PayerCountry = [Enum].Parse(GetType(com.paypal.soap.api.CountryCodeType), buyerCountry)
         req.DoDirectPaymentRequestDetails.CreditCard.CardOwner.Address = New com.paypal.soap.api.AddressType
         req.DoDirectPaymentRequestDetails.CreditCard.CardOwner.Address.Street1 = buyerAddress1
         req.DoDirectPaymentRequestDetails.CreditCard.CardOwner.Address.Street2 = buyerAddress2
         req.DoDirectPaymentRequestDetails.CreditCard.CardOwner.Address.CityName = buyerCity
         req.DoDirectPaymentRequestDetails.CreditCard.CardOwner.Address.StateOrProvince = buyerState
         req.DoDirectPaymentRequestDetails.CreditCard.CardOwner.Address.PostalCode = buyerZipCode
-        req.DoDirectPaymentRequestDetails.CreditCard.CardOwner.Address.Country = com.paypal.soap.api.CountryCodeType.US
+        req.DoDirectPaymentRequestDetails.CreditCard.CardOwner.Address.Country = [Enum].Parse(GetType(com.paypal.soap.api.CountryCodeType), buyerCountry)
         req.DoDirectPaymentRequestDetails.CreditCard.CardOwner.Address.CountrySpecified = True
         req.DoDirectPaymentRequestDetails.CreditCard.CardOwner.PayerName = New com.paypal.soap.api.PersonNameType
         req.DoDirectPaymentRequestDetails.CreditCard.CardOwner.PayerName.FirstName = buyerFirstName
@@ -111,7 +116,7 @@ Public Class PayPalAPI
             req.DoDirectPaymentRequestDetails.PaymentDetails.ShipToAddress.CityName = s_city
             req.DoDirectPaymentRequestDetails.PaymentDetails.ShipToAddress.StateOrProvince = s_state
             req.DoDirectPaymentRequestDetails.PaymentDetails.ShipToAddress.PostalCode = s_zip
-            req.DoDirectPaymentRequestDetails.PaymentDetails.ShipToAddress.Country = com.paypal.soap.api.CountryCodeType.US
+            req.DoDirectPaymentRequestDetails.PaymentDetails.ShipToAddress.Country = [Enum].Parse(GetType(com.paypal.soap.api.CountryCodeType), s_country)
             req.DoDirectPaymentRequestDetails.PaymentDetails.ShipToAddress.CountrySpecified = True
         End If
 

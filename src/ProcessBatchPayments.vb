@@ -81,6 +81,7 @@ Public Class ProcessBatchPayments
         Try
             fileStrm = New FileStream(common.getAppDirectory() + fnm, FileMode.Open)
         Catch ex As Exception
+            Me.ProcessButton.Enabled = False
             Exit Sub
         End Try
 
@@ -146,6 +147,7 @@ Public Class ProcessBatchPayments
         Try
             fileStrm = New FileStream(common.getAppDirectory() + fnm, FileMode.Open)
         Catch ex As Exception
+            Me.ProcessButton.Enabled = False
             Exit Sub
         End Try
 
@@ -218,13 +220,16 @@ Public Class ProcessBatchPayments
         ''' if process fails leave the file and give message 
 
         Dim datastring As String = String.Empty
+        ' The log gets the request without the card's number, expiry, code and track data.
+        Dim logstring As String = String.Empty
         For Each k As String In objInf
             Dim v As String = objInf.Item(k)
             datastring = datastring & k & "=" & HttpUtility.UrlEncode(v) & "&"
+            If k <> "CardNum" And k <> "ExpDate" And k <> "CVNum" And k <> "MagData" Then logstring = logstring & k & "=" & HttpUtility.UrlEncode(v) & "&"
         Next
         datastring = datastring.Substring(0, datastring.Length - 1)
 
-        common.writeCommentToCurrentLog(datastring)
+        common.writeCommentToCurrentLog(logstring)
 
         Dim responseStr As String = String.Empty
         Dim hpsResp As New common.HPSResponse
@@ -360,7 +365,7 @@ Public Class ProcessBatchPayments
                     errorString = errorString + common.getCVVExplain(responseVals(38).Trim(Char.Parse("|")))
                 End If
                 If responseVals(2).Trim(Char.Parse("|")) = "45" Then
-                    If errorString.Length > 1 Then errorString = errorString + "<br>n"
+                    If errorString.Length > 1 Then errorString = errorString + vbCrLf
                     errorString = errorString & My.Resources.TheAddressVerificationSystemAVSReturnedTheFollowingError
                     errorString = errorString + common.getAVSExplain(responseVals(5).Trim(Char.Parse("|")))
                 End If

@@ -65,10 +65,10 @@ Public Class SelectSalesReceiptDialog
                     If item.Tag.SelectSingleNode("//TotalAmount") IsNot Nothing Then
                         item.SubItems.Add(item.Tag.SelectSingleNode("//TotalAmount").InnerXml.ToString)
                     Else
-                        If item.Tag.SelectSingleNode("//BalanceRemaining") IsNot Nothing Then
-                            If item.Tag.name = "InvoiceRet" Then
-                                item.SubItems.Add(item.Tag.SelectSingleNode("//BalanceRemaining").InnerXml.ToString)
-                            End If
+                        If item.Tag.SelectSingleNode("//BalanceRemaining") IsNot Nothing AndAlso item.Tag.name = "InvoiceRet" Then
+                            item.SubItems.Add(item.Tag.SelectSingleNode("//BalanceRemaining").InnerXml.ToString)
+                        Else
+                            item.SubItems.Add("")
                         End If
                     End If
                 End If
@@ -95,6 +95,8 @@ Public Class SelectSalesReceiptDialog
     End Sub
 
     Private Sub SelectSalesReceiptDialog_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDoubleClick
+        ' With no row selected the double-click chooses nothing.
+        If ListView1.SelectedItems.Count = 0 Then Exit Sub
         node = ListView1.SelectedItems(0).Tag
         Me.Close()
     End Sub

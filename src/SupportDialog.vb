@@ -24,11 +24,11 @@ Public Class SupportDialog
     Private Sub Send_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Send_Button.Click
         Me.ErrorProvider1.Clear()
 
-        ' Local part allows letters, digits, _ - and dots. The domain is dotted labels or a
-        ' bracketed IPv4 prefix, ending in 2 to 4 letters or 1 to 3 digits.
-        Dim eexpr As String = "^([a-zA-Z0-9_\-\.]+)@((\[[0-9]{1,3}\." & _
+        ' Local part allows letters, digits, _ - + and dots. The domain is dotted labels or a
+        ' bracketed IPv4 prefix, ending in 2 or more letters or 1 to 3 digits.
+        Dim eexpr As String = "^([a-zA-Z0-9_\-\.\+]+)@((\[[0-9]{1,3}\." & _
          "[0-9]{1,3}\.[0-9]{1,3}\.)|(([a-zA-Z0-9\-]+\" & _
-         ".)+))([a-zA-Z]{2,4}|[0-9]{1,3})(\]?)$"
+         ".)+))([a-zA-Z]{2,}|[0-9]{1,3})(\]?)$"
         Dim m As Match
 
         m = Regex.Match(Me.emailadr.Text, eexpr)
@@ -228,16 +228,22 @@ Public Class SupportDialog
         End Try
 
 
+        ' An XML comment may not hold "--" nor end with "-": a space follows each such hyphen.
+        For Each c As Xml.XmlNode In exdoc.SelectNodes("//comment()")
+            c.Value = Regex.Replace(c.Value, "-(?=-|$)", "- ")
+        Next
+
         Dim returnstream As System.IO.StreamReader = Nothing
         Dim webresp As System.Net.WebResponse = Nothing
+        Dim postnewpurchasestream As System.Xml.XmlTextWriter = Nothing
         Dim responsestring As String = ""
-        ' Any network or server failure leaves responsestring empty, so nothing is shown.
+        ' A network or server failure is shown, and the dialog stays open to send again.
         Try
             Dim webreq As System.Net.WebRequest
             webreq = System.Net.WebRequest.Create(supporturl)
             webreq.Method = "POST"
             webreq.ContentType = "text/xml"
-            Dim postnewpurchasestream As New System.Xml.XmlTextWriter(webreq.GetRequestStream(), System.Text.Encoding.UTF8)
+            postnewpurchasestream = New System.Xml.XmlTextWriter(webreq.GetRequestStream(), System.Text.Encoding.UTF8)
             exdoc.WriteTo(postnewpurchasestream)
             postnewpurchasestream.Close()
             webresp = webreq.GetResponse
@@ -245,8 +251,11 @@ Public Class SupportDialog
             returnstream = New System.IO.StreamReader(webresp.GetResponseStream())
             responsestring = returnstream.ReadToEnd
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, My.Resources.ProblemMessage)
+            Me.Cursor = Cursors.Default
+            Exit Sub
         Finally
+            If postnewpurchasestream IsNot Nothing Then postnewpurchasestream.Close()
             If returnstream IsNot Nothing Then
                 returnstream.Close()
             End If
@@ -272,14 +281,14 @@ Public Class SupportDialog
 
     Private Sub Label1_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles Label1.MouseHover
         Label1.Cursor = Cursors.Help
-        ' A new ToolTip is created on every hover.
-        Dim ttip As New ToolTip
+        ' One ToolTip for the label, made at the first hover.
+        Static ttip As New ToolTip
         ttip.SetToolTip(Me.Label1, My.Resources.PleaseEnterACorrectEmailAddressOtherwiseWeCannotAnswerYourQuestion)
     End Sub
 
     Private Sub Label3_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles Label3.MouseHover
         Label3.Cursor = Cursors.Help
-        Dim ttip As New ToolTip
+        Static ttip As New ToolTip
         ttip.SetToolTip(Me.Label3, My.Resources.ThereIsFreeSupportFor30DaysAfterInstallationYouCanPurchaseASupportTicketAtWwwEvvatroCom)
     End Sub
 

@@ -252,6 +252,8 @@ Public Class qbAccessViaQBxml
             ' equal to AUTOLOGIN (case-insensitive) and the error is one of these three numbers.
             ' Any other failure shows the error and closes what was opened.
             If sTmp.ToUpper = "AUTOLOGIN" And (Err.Number = -2147220472 Or Err.Number = -2147220457 Or Err.Number = -2147220458) Then
+                ' What was opened is closed; the retry opens a new connection.
+                If Len(ticket) = 0 Then qbXMLRP.CloseConnection() Else closeConnection("QBD Retry " & e.Message.ToString)
                 qbtimer.Interval = 10000
                 qbtimer.Enabled = True
                 qbtimer.Tag = qbfilename
@@ -284,6 +286,7 @@ Public Class qbAccessViaQBxml
             qbXMLRP.CloseConnection()
         Catch ex As Exception
         End Try
+        qbtimer.Enabled = False
         ticket = ""
         common.writeCommentToCurrentLog("QuickBooks disconnected. " & reason)
     End Sub
@@ -921,14 +924,15 @@ Public Class qbAccessViaQBxml
         request &= "<TxnDate>" & DateTime.Today.ToString("yyyy-MM-dd") & "</TxnDate>"
         request &= "<RefNumber>" & refnumberxml.InnerText & "</RefNumber>"
 
-        ' Two decimals with a leading zero: "12.5" becomes "12.50" and ".5" becomes "0.50". The
-        ' Memo below keeps the amount exactly as passed.
-        request &= "<TotalAmount>" & FormatNumber(amount, 2, TriState.True) & "</TotalAmount>"
+        ' Two decimals with a leading zero and no thousands separator: "12.5" becomes "12.50",
+        ' ".5" becomes "0.50" and "1250" becomes "1250.00". The Memo below keeps the amount
+        ' exactly as passed.
+        request &= "<TotalAmount>" & FormatNumber(amount, 2, TriState.True, TriState.UseDefault, TriState.False) & "</TotalAmount>"
         request &= "<Memo>" & transID & "/" & authcode & "/" & amount & "</Memo>"
 
         request &= "<AppliedToTxnAdd>"
         request &= "<TxnID>" & txIDxml.InnerText & "</TxnID>"
-        request &= "<PaymentAmount>" & FormatNumber(amount, 2, TriState.True) & "</PaymentAmount>"
+        request &= "<PaymentAmount>" & FormatNumber(amount, 2, TriState.True, TriState.UseDefault, TriState.False) & "</PaymentAmount>"
         request &= "</AppliedToTxnAdd>"
 
         request &= "</ReceivePaymentAdd></ReceivePaymentAddRq>"

@@ -28,6 +28,11 @@ Namespace com.paypal.soap.api
         Authorization
         Sale
     End Enum
+    Public Enum RefundType
+        Other
+        Full
+        [Partial]
+    End Enum
     Public Enum AckCodeType
         Success
         Failure
@@ -117,6 +122,9 @@ Namespace com.paypal.soap.api
     Public Class RefundTransactionRequestType
         Inherits AbstractRequestType
         Public TransactionID As String
+        Public RefundType As RefundType
+        Public RefundTypeSpecified As Boolean
+        Public Amount As BasicAmountType
     End Class
     Public Class RefundTransactionReq
         Public RefundTransactionRequest As RefundTransactionRequestType
@@ -209,17 +217,19 @@ Namespace com.paypal.soap.api
         Public Url As String
         Public RequesterCredentials As CustomSecurityHeaderType
 
-        ' Refunds what is left of a sale or capture issued here.
+        ' Refunds the amount of a partial refund, else what is left, of a sale or capture issued here.
         Public Function RefundTransaction(ByVal req As RefundTransactionReq) As RefundTransactionResponseType
             If Not Ledger.Authenticated(RequesterCredentials) Then Return Ledger.Failed(Of RefundTransactionResponseType)("login")
-            Dim id As String = req.RefundTransactionRequest.TransactionID
-            Dim left As Decimal = Ledger.Left(id, "Sale", "Capture")
-            Dim fault As String = Ledger.Take(id, Nothing, True, "Sale", "Capture")
+            Dim rq As RefundTransactionRequestType = req.RefundTransactionRequest
+            Dim id As String = rq.TransactionID
+            Dim part As Boolean = rq.RefundTypeSpecified And rq.RefundType = RefundType.Partial
+            Dim refunded As Decimal = If(part, Money(rq.Amount.Value), Ledger.Left(id, "Sale", "Capture"))
+            Dim fault As String = Ledger.Take(id, refunded, Not part, "Sale", "Capture")
             If fault <> String.Empty Then Return Ledger.Failed(Of RefundTransactionResponseType)(fault)
             Dim r As New RefundTransactionResponseType
             r.Ack = AckCodeType.Success
-            r.RefundTransactionID = Ledger.Issue("Refund", left)
-            r.GrossRefundAmount = Ledger.Amount(left)
+            r.RefundTransactionID = Ledger.Issue("Refund", refunded)
+            r.GrossRefundAmount = Ledger.Amount(refunded)
             Return r
         End Function
     End Class

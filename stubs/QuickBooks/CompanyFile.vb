@@ -162,9 +162,12 @@ Namespace QuickBooksStandIn
             Return DateTimeOffset.Parse(s, CultureInfo.InvariantCulture, DateTimeStyles.AssumeLocal)
         End Function
 
+        ' A qbXML amount (AMTTYPE): sign, digits and a decimal point, no thousands separators.
         Private Shared Function Amount(ByVal s As String) As Decimal
             If s = "" Then Return 0
-            Return Decimal.Parse(s, NumberStyles.Number, CultureInfo.InvariantCulture)
+            Dim d As Decimal
+            If Decimal.TryParse(s, NumberStyles.Float And Not NumberStyles.AllowExponent, CultureInfo.InvariantCulture, d) Then Return d
+            Throw New COMException("QuickBooks found an error when parsing the provided XML text stream. Invalid amount: " & s, -2147220480)
         End Function
 
         Private Shared Function Money(ByVal d As Decimal) As String

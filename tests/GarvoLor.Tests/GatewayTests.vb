@@ -101,6 +101,7 @@ Public Class GatewayTests
             Ui.Run(Sub() ppd.DeleteButton.PerformClick())
             Assert.False(File.Exists(AppDir() & name))
             Assert.Empty(ppd.ListBox1.Items)
+            Assert.False(ppd.ProcessButton.Enabled, "nothing left to charge")
             Assert.False(main.ProcessPaymentBtn.Enabled)
         Finally
             Close(ppd)
@@ -120,6 +121,10 @@ Public Class GatewayTests
         CleanAppDir()
         ApprovedAndKeptInTrialUntilDeleted("HPS", Hps("1", "5555555555554444", GoodExpiry, "30.00"))
         Assert.Equal("Z", LogEntries().Item(0)("AVS").InnerText)
+        Dim log As String = File.ReadAllText(AppDir() & Date.Now.ToString("yyyyMMdd") & "commonlog.txt")
+        Assert.Contains("InvNum=INV1", log)
+        Assert.DoesNotContain("5555555555554444", log)
+        Assert.DoesNotContain("ExpDate", log)
     End Sub
 
     ''' <summary>Processes each stored batch: Label1 tells the decline reason, the batch stays and the log says why.</summary>
@@ -183,10 +188,13 @@ Public Class GatewayTests
         Assert.Equal("Y", sale.AVSCode)
         Assert.Equal("M", sale.CVV2Code)
 
-        Dim refund As RefundTransactionResponseType = api.DoRefund(sale.TransactionID, 19.99)
+        ' A part, then the rest; nothing is left after that.
+        Dim refund As RefundTransactionResponseType = api.DoRefund(sale.TransactionID, 5)
         Assert.Equal(AckCodeType.Success, refund.Ack)
         Assert.NotEqual(sale.TransactionID, refund.RefundTransactionID)
-        Assert.Equal("19.99", refund.GrossRefundAmount.Value)
+        Assert.Equal("5.00", refund.GrossRefundAmount.Value)
+        Assert.Equal("14.99", api.DoRefund(sale.TransactionID, 14.99).GrossRefundAmount.Value)
+        Assert.Equal(AckCodeType.Failure, api.DoRefund(sale.TransactionID, 1).Ack)
 
         Assert.Contains("valid credit card number", PayPalSale(api, "4111111111111112", future.Month, future.Year, "19.99").Errors(0).LongMessage)
         Assert.Contains("expired", PayPalSale(api, "4111111111111111", past.Month, past.Year, "19.99").Errors(0).LongMessage)

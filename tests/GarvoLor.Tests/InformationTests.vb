@@ -1,4 +1,43 @@
 Public Class InformationTests
+    ''' <summary>The support desk, in this process: a request to it keeps what is posted and answers, or fails.</summary>
+    Private Class Desk
+        Implements Net.IWebRequestCreate
+        Public Shared Posted As String
+        Public Shared Refuse As Boolean
+
+        Public Function Create(ByVal uri As Uri) As Net.WebRequest Implements Net.IWebRequestCreate.Create
+            Return New DeskRequest
+        End Function
+    End Class
+
+    Private Class DeskRequest
+        Inherits Net.WebRequest
+        Private ReadOnly body As New MemoryStream
+        Public Overrides Property Method As String
+        Public Overrides Property ContentType As String
+
+        Public Overrides Function GetRequestStream() As Stream
+            Return body
+        End Function
+
+        Public Overrides Function GetResponse() As Net.WebResponse
+            If Desk.Refuse Then Throw New Net.WebException("The support desk did not answer.")
+            Desk.Posted = Text.Encoding.UTF8.GetString(body.ToArray())
+            Return New DeskResponse
+        End Function
+    End Class
+
+    Private Class DeskResponse
+        Inherits Net.WebResponse
+
+        Public Overrides Function GetResponseStream() As Stream
+            Return New MemoryStream(Text.Encoding.UTF8.GetBytes("Ticket 42 opened"))
+        End Function
+
+        Public Overrides Sub Close()
+        End Sub
+    End Class
+
     Private Function StartMain() As GarvoLor.MainForm
         CleanAppDir()
         SaveSettings(New Collections.Specialized.ListDictionary)
@@ -54,9 +93,18 @@ Public Class InformationTests
             Ui.Run(Sub() support.Send_Button.PerformClick())
             Assert.NotEqual("", support.ErrorProvider1.GetError(support.Text1))
             Assert.True(support.Visible)
-            ' Both checked: the diagnostics are sent and the dialog closes.
-            support.Text1.Text = "The card form does not open."
+            ' Both checked: a desk that does not answer is told, and the dialog stays to send again.
+            Net.WebRequest.RegisterPrefix("https://www.support-desk.example/", New Desk)
+            Desk.Refuse = True
+            support.Text1.Text = "The card form -- does not open -"
             Ui.Run(Sub() support.Send_Button.PerformClick())
+            Assert.Contains("The support desk did not answer.", Messages)
+            Assert.True(support.Visible)
+            ' The diagnostics are sent, its answer is shown and the dialog closes.
+            Desk.Refuse = False
+            Ui.Run(Sub() support.Send_Button.PerformClick())
+            Assert.Contains("<!--Question: The card form - - does not open - -->", Desk.Posted)
+            Assert.Contains("Ticket 42 opened", Messages)
             Assert.False(support.Visible)
         Finally
             main.Close()

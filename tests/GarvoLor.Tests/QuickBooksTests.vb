@@ -154,18 +154,24 @@ Public Class QuickBooksTests
 
     <Fact>
     Public Sub WaitForPaymentListsTheRecentTransactions()
-        Dim main = StartDesktop("Visa", False)
+        ' Settings without transaction types (txAllowed) still list them.
+        Dim main = StartDesktop("Visa", False, Nothing)
         Try
             Enter("QBCompanyInbox", SalesReceipt("3102", "Visa"))
             Dim rows As New List(Of String)
+            Dim openAfterBackgroundDoubleClick As Boolean
             Ui.OnDialog = Sub(f)
                               For Each item As ListViewItem In DirectCast(f, GarvoLor.SelectSalesReceiptDialog).ListView1.Items
                                   rows.Add(item.Text & " " & item.SubItems(1).Text & " " & item.SubItems(3).Text)
                               Next
+                              ' A double-click on the dialog's background with no row selected.
+                              GetType(Control).GetMethod("OnMouseDoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f, {New MouseEventArgs(MouseButtons.Left, 2, 5, 5, 0)})
+                              openAfterBackgroundDoubleClick = f.Visible
                               f.Close()
                           End Sub
             Ui.Run(Sub() main.POSButton.PerformClick())
             Assert.Equal({"SalesReceipt Ben Carter 25.00"}, rows.ToArray())
+            Assert.True(openAfterBackgroundDoubleClick)
         Finally
             main.Close()
         End Try
@@ -191,6 +197,14 @@ Public Class QuickBooksTests
             Ui.Run(Sub() main.qbAccess.createReceivePaymentForInvoice(invoice, "140", "AUTH43", "9002", "Invoice", "Modify"))
             Assert.Equal(0, main.qbAccess.queryInvoices().SelectNodes("//InvoiceRet").Count)
             Assert.Equal("9002/AUTH43/140.00", main.qbAccess.getInvoice("47-1190000001").SelectSingleNode("//DataExtRet[DataExtName='Q_Authorization']/DataExtValue").InnerText)
+
+            ' An amount of a thousand or more goes to QuickBooks without a thousands separator.
+            Enter("QBCompanyInbox", "<InvoiceRet><CustomerRef><ListID>30-1190000001</ListID></CustomerRef><RefNumber>1004</RefNumber>" &
+                  "<Subtotal>1250.00</Subtotal><BalanceRemaining>1250.00</BalanceRemaining></InvoiceRet>")
+            Dim large As XmlNode = main.qbAccess.queryInvoices().SelectSingleNode("//InvoiceRet[RefNumber='1004']/TxnID")
+            invoice = main.qbAccess.getInvoice(large.InnerText)
+            Ui.Run(Sub() main.qbAccess.createReceivePaymentForInvoice(invoice, "1250", "AUTH44", "9003", "Invoice", "Add"))
+            Assert.Equal("0.00", main.qbAccess.getInvoice(large.InnerText).SelectSingleNode("//BalanceRemaining").InnerText)
         Finally
             main.Close()
         End Try

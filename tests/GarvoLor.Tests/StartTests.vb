@@ -12,4 +12,18 @@ Public Class StartTests
             main.Close()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub ASettingsFileThatCannotBeReadAsksForSettings()
+        CleanAppDir()
+        File.WriteAllText(AppDir() & "QBAMSettings.dat", "garbage")
+        Dim main As GarvoLor.MainForm = OpenMain()
+        Try
+            Assert.True(main.Visible)
+            Assert.Contains(Messages, Function(m) m.Contains("Please create your settings"))
+            Assert.Empty(main.Settings)
+        Finally
+            main.Close()
+        End Try
+    End Sub
 End Class
