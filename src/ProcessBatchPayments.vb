@@ -220,12 +220,13 @@ Public Class ProcessBatchPayments
         ''' if process fails leave the file and give message 
 
         Dim datastring As String = String.Empty
-        ' The log gets the request without the card's number, expiry, code and track data.
+        ' The log gets the request without the password and the card's number, expiry, code and
+        ' track data.
         Dim logstring As String = String.Empty
         For Each k As String In objInf
             Dim v As String = objInf.Item(k)
             datastring = datastring & k & "=" & HttpUtility.UrlEncode(v) & "&"
-            If k <> "CardNum" And k <> "ExpDate" And k <> "CVNum" And k <> "MagData" Then logstring = logstring & k & "=" & HttpUtility.UrlEncode(v) & "&"
+            If k <> "Password" And k <> "CardNum" And k <> "ExpDate" And k <> "CVNum" And k <> "MagData" Then logstring = logstring & k & "=" & HttpUtility.UrlEncode(v) & "&"
         Next
         datastring = datastring.Substring(0, datastring.Length - 1)
 

@@ -125,6 +125,7 @@ Public Class GatewayTests
         Assert.Contains("InvNum=INV1", log)
         Assert.DoesNotContain("5555555555554444", log)
         Assert.DoesNotContain("ExpDate", log)
+        Assert.DoesNotContain("hpspass", log)
     End Sub
 
     ''' <summary>Processes each stored batch: Label1 tells the decline reason, the batch stays and the log says why.</summary>
