@@ -21,29 +21,29 @@ Partial Class MainForm
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(MainForm))
-        Me.Timer1 = New System.Windows.Forms.Timer(Me.components)
+        Me.EventTimer = New System.Windows.Forms.Timer(Me.components)
         Me.MainMenu1 = New System.Windows.Forms.MainMenu(Me.components)
-        Me.MenuItem1 = New System.Windows.Forms.MenuItem
+        Me.ToolsMenu = New System.Windows.Forms.MenuItem
         Me.SubscribeMenu = New System.Windows.Forms.MenuItem
-        Me.MenuItem2 = New System.Windows.Forms.MenuItem
-        Me.MenuItem13 = New System.Windows.Forms.MenuItem
-        Me.ManulPayMenu = New System.Windows.Forms.MenuItem
-        Me.MenuItem8 = New System.Windows.Forms.MenuItem
-        Me.MenuItem3 = New System.Windows.Forms.MenuItem
-        Me.MenuItem4 = New System.Windows.Forms.MenuItem
-        Me.MenuItem7 = New System.Windows.Forms.MenuItem
-        Me.MenuItem11 = New System.Windows.Forms.MenuItem
-        Me.MenuItem5 = New System.Windows.Forms.MenuItem
-        Me.MenuItem6 = New System.Windows.Forms.MenuItem
-        Me.MenuItem9 = New System.Windows.Forms.MenuItem
-        Me.MenuItem12 = New System.Windows.Forms.MenuItem
-        Me.MenuItem14 = New System.Windows.Forms.MenuItem
-        Me.MenuItem10 = New System.Windows.Forms.MenuItem
-        Me.MenuItem18 = New System.Windows.Forms.MenuItem
-        Me.MenuItem19 = New System.Windows.Forms.MenuItem
-        Me.MenuItem15 = New System.Windows.Forms.MenuItem
-        Me.MenuItem16 = New System.Windows.Forms.MenuItem
-        Me.MenuItem17 = New System.Windows.Forms.MenuItem
+        Me.SettingsMenu = New System.Windows.Forms.MenuItem
+        Me.ToolsSeparator = New System.Windows.Forms.MenuItem
+        Me.ManualPayMenu = New System.Windows.Forms.MenuItem
+        Me.GetSalesReceiptMenu = New System.Windows.Forms.MenuItem
+        Me.InformationMenu = New System.Windows.Forms.MenuItem
+        Me.AboutMenu = New System.Windows.Forms.MenuItem
+        Me.HelpMenu = New System.Windows.Forms.MenuItem
+        Me.InformationSeparator1 = New System.Windows.Forms.MenuItem
+        Me.RegisterMenu = New System.Windows.Forms.MenuItem
+        Me.UnregisterMenu = New System.Windows.Forms.MenuItem
+        Me.SupportMenu = New System.Windows.Forms.MenuItem
+        Me.InformationSeparator2 = New System.Windows.Forms.MenuItem
+        Me.ViewSalesLogMenu = New System.Windows.Forms.MenuItem
+        Me.ViewApplicationLogMenu = New System.Windows.Forms.MenuItem
+        Me.ViewSalesReceiptByRefMenu = New System.Windows.Forms.MenuItem
+        Me.ViewTransactionLogMenu = New System.Windows.Forms.MenuItem
+        Me.ReportsMenu = New System.Windows.Forms.MenuItem
+        Me.TransactionReportMenu = New System.Windows.Forms.MenuItem
+        Me.SalesReportMenu = New System.Windows.Forms.MenuItem
         Me.ResetTimer = New System.Windows.Forms.Timer(Me.components)
         Me.NotifyIcon1 = New System.Windows.Forms.NotifyIcon(Me.components)
         Me.POSButton = New System.Windows.Forms.Button
@@ -61,124 +61,124 @@ Partial Class MainForm
         Me.getInvinQBBtn = New System.Windows.Forms.Button
         Me.SuspendLayout()
         '
-        'Timer1
+        'EventTimer
         '
-        Me.Timer1.Interval = 1000
+        Me.EventTimer.Interval = 1000
         '
         'MainMenu1
         '
-        Me.MainMenu1.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuItem1, Me.MenuItem3, Me.MenuItem15})
+        Me.MainMenu1.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.ToolsMenu, Me.InformationMenu, Me.ReportsMenu})
         '
-        'MenuItem1
+        'ToolsMenu
         '
-        Me.MenuItem1.Index = 0
-        Me.MenuItem1.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.SubscribeMenu, Me.MenuItem2, Me.MenuItem13, Me.ManulPayMenu, Me.MenuItem8})
-        Me.MenuItem1.Text = "&Tools"
+        Me.ToolsMenu.Index = 0
+        Me.ToolsMenu.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.SubscribeMenu, Me.SettingsMenu, Me.ToolsSeparator, Me.ManualPayMenu, Me.GetSalesReceiptMenu})
+        Me.ToolsMenu.Text = "&Tools"
         '
         'SubscribeMenu
         '
         Me.SubscribeMenu.Index = 0
         Me.SubscribeMenu.Text = "Initialize"
         '
-        'MenuItem2
+        'SettingsMenu
         '
-        Me.MenuItem2.Index = 1
-        Me.MenuItem2.Text = "&Settings"
+        Me.SettingsMenu.Index = 1
+        Me.SettingsMenu.Text = "&Settings"
         '
-        'MenuItem13
+        'ToolsSeparator
         '
-        Me.MenuItem13.Index = 2
-        Me.MenuItem13.Text = "-"
+        Me.ToolsSeparator.Index = 2
+        Me.ToolsSeparator.Text = "-"
         '
-        'ManulPayMenu
+        'ManualPayMenu
         '
-        Me.ManulPayMenu.Index = 3
-        Me.ManulPayMenu.Text = "&Virtual Terminal"
+        Me.ManualPayMenu.Index = 3
+        Me.ManualPayMenu.Text = "&Virtual Terminal"
         '
-        'MenuItem8
+        'GetSalesReceiptMenu
         '
-        Me.MenuItem8.Index = 4
-        Me.MenuItem8.Text = "Get &Sales receipt from QuickBooks"
-        Me.MenuItem8.Visible = False
+        Me.GetSalesReceiptMenu.Index = 4
+        Me.GetSalesReceiptMenu.Text = "Get &Sales receipt from QuickBooks"
+        Me.GetSalesReceiptMenu.Visible = False
         '
-        'MenuItem3
+        'InformationMenu
         '
-        Me.MenuItem3.Index = 1
-        Me.MenuItem3.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuItem4, Me.MenuItem7, Me.MenuItem11, Me.MenuItem5, Me.MenuItem6, Me.MenuItem9, Me.MenuItem12, Me.MenuItem14, Me.MenuItem10, Me.MenuItem18, Me.MenuItem19})
-        Me.MenuItem3.Text = "&Information"
+        Me.InformationMenu.Index = 1
+        Me.InformationMenu.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.AboutMenu, Me.HelpMenu, Me.InformationSeparator1, Me.RegisterMenu, Me.UnregisterMenu, Me.SupportMenu, Me.InformationSeparator2, Me.ViewSalesLogMenu, Me.ViewApplicationLogMenu, Me.ViewSalesReceiptByRefMenu, Me.ViewTransactionLogMenu})
+        Me.InformationMenu.Text = "&Information"
         '
-        'MenuItem4
+        'AboutMenu
         '
-        Me.MenuItem4.Index = 0
-        Me.MenuItem4.Text = "&About"
+        Me.AboutMenu.Index = 0
+        Me.AboutMenu.Text = "&About"
         '
-        'MenuItem7
+        'HelpMenu
         '
-        Me.MenuItem7.Index = 1
-        Me.MenuItem7.Text = "&Help"
+        Me.HelpMenu.Index = 1
+        Me.HelpMenu.Text = "&Help"
         '
-        'MenuItem11
+        'InformationSeparator1
         '
-        Me.MenuItem11.Index = 2
-        Me.MenuItem11.Text = "-"
+        Me.InformationSeparator1.Index = 2
+        Me.InformationSeparator1.Text = "-"
         '
-        'MenuItem5
+        'RegisterMenu
         '
-        Me.MenuItem5.Index = 3
-        Me.MenuItem5.Text = "&Register"
+        Me.RegisterMenu.Index = 3
+        Me.RegisterMenu.Text = "&Register"
         '
-        'MenuItem6
+        'UnregisterMenu
         '
-        Me.MenuItem6.Index = 4
-        Me.MenuItem6.Text = "&Un-Register"
+        Me.UnregisterMenu.Index = 4
+        Me.UnregisterMenu.Text = "&Un-Register"
         '
-        'MenuItem9
+        'SupportMenu
         '
-        Me.MenuItem9.Index = 5
-        Me.MenuItem9.Text = "&Support"
+        Me.SupportMenu.Index = 5
+        Me.SupportMenu.Text = "&Support"
         '
-        'MenuItem12
+        'InformationSeparator2
         '
-        Me.MenuItem12.Index = 6
-        Me.MenuItem12.Text = "-"
+        Me.InformationSeparator2.Index = 6
+        Me.InformationSeparator2.Text = "-"
         '
-        'MenuItem14
+        'ViewSalesLogMenu
         '
-        Me.MenuItem14.Index = 7
-        Me.MenuItem14.Text = "View Sales Log"
-        Me.MenuItem14.Visible = False
+        Me.ViewSalesLogMenu.Index = 7
+        Me.ViewSalesLogMenu.Text = "View Sales Log"
+        Me.ViewSalesLogMenu.Visible = False
         '
-        'MenuItem10
+        'ViewApplicationLogMenu
         '
-        Me.MenuItem10.Index = 8
-        Me.MenuItem10.Text = "&View Application Log"
+        Me.ViewApplicationLogMenu.Index = 8
+        Me.ViewApplicationLogMenu.Text = "&View Application Log"
         '
-        'MenuItem18
+        'ViewSalesReceiptByRefMenu
         '
-        Me.MenuItem18.Index = 9
-        Me.MenuItem18.Text = "View Sales Receipt by RefNumber"
-        Me.MenuItem18.Visible = False
+        Me.ViewSalesReceiptByRefMenu.Index = 9
+        Me.ViewSalesReceiptByRefMenu.Text = "View Sales Receipt by RefNumber"
+        Me.ViewSalesReceiptByRefMenu.Visible = False
         '
-        'MenuItem19
+        'ViewTransactionLogMenu
         '
-        Me.MenuItem19.Index = 10
-        Me.MenuItem19.Text = "View Transaction Log"
+        Me.ViewTransactionLogMenu.Index = 10
+        Me.ViewTransactionLogMenu.Text = "View Transaction Log"
         '
-        'MenuItem15
+        'ReportsMenu
         '
-        Me.MenuItem15.Index = 2
-        Me.MenuItem15.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuItem16, Me.MenuItem17})
-        Me.MenuItem15.Text = "Reports"
+        Me.ReportsMenu.Index = 2
+        Me.ReportsMenu.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.TransactionReportMenu, Me.SalesReportMenu})
+        Me.ReportsMenu.Text = "Reports"
         '
-        'MenuItem16
+        'TransactionReportMenu
         '
-        Me.MenuItem16.Index = 0
-        Me.MenuItem16.Text = "Transaction Report"
+        Me.TransactionReportMenu.Index = 0
+        Me.TransactionReportMenu.Text = "Transaction Report"
         '
-        'MenuItem17
+        'SalesReportMenu
         '
-        Me.MenuItem17.Index = 1
-        Me.MenuItem17.Text = "Sales Report"
+        Me.SalesReportMenu.Index = 1
+        Me.SalesReportMenu.Text = "Sales Report"
         '
         'ResetTimer
         '
@@ -353,20 +353,20 @@ Partial Class MainForm
 
     End Sub
 
-    Friend WithEvents Timer1 As System.Windows.Forms.Timer
+    Friend WithEvents EventTimer As System.Windows.Forms.Timer
     Friend WithEvents MainMenu1 As System.Windows.Forms.MainMenu
-    Friend WithEvents MenuItem1 As System.Windows.Forms.MenuItem
+    Friend WithEvents ToolsMenu As System.Windows.Forms.MenuItem
     Friend WithEvents SubscribeMenu As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem2 As System.Windows.Forms.MenuItem
-    Friend WithEvents ManulPayMenu As System.Windows.Forms.MenuItem
+    Friend WithEvents SettingsMenu As System.Windows.Forms.MenuItem
+    Friend WithEvents ManualPayMenu As System.Windows.Forms.MenuItem
     Friend WithEvents ResetTimer As System.Windows.Forms.Timer
-    Friend WithEvents MenuItem3 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem4 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem5 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem6 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem7 As System.Windows.Forms.MenuItem
+    Friend WithEvents InformationMenu As System.Windows.Forms.MenuItem
+    Friend WithEvents AboutMenu As System.Windows.Forms.MenuItem
+    Friend WithEvents RegisterMenu As System.Windows.Forms.MenuItem
+    Friend WithEvents UnregisterMenu As System.Windows.Forms.MenuItem
+    Friend WithEvents HelpMenu As System.Windows.Forms.MenuItem
     Friend WithEvents NotifyIcon1 As System.Windows.Forms.NotifyIcon
-    Friend WithEvents MenuItem8 As System.Windows.Forms.MenuItem
+    Friend WithEvents GetSalesReceiptMenu As System.Windows.Forms.MenuItem
     Friend WithEvents POSButton As System.Windows.Forms.Button
     Friend WithEvents HelpBtn As System.Windows.Forms.Button
     Friend WithEvents ViewLogBtn As System.Windows.Forms.Button
@@ -376,20 +376,20 @@ Partial Class MainForm
     Friend WithEvents ManualPaymentBtn As System.Windows.Forms.Button
     Friend WithEvents SelectQBBtn As System.Windows.Forms.Button
     Friend WithEvents SelectQBListbox As System.Windows.Forms.ListBox
-    Friend WithEvents MenuItem9 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem13 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem11 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem12 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem10 As System.Windows.Forms.MenuItem
+    Friend WithEvents SupportMenu As System.Windows.Forms.MenuItem
+    Friend WithEvents ToolsSeparator As System.Windows.Forms.MenuItem
+    Friend WithEvents InformationSeparator1 As System.Windows.Forms.MenuItem
+    Friend WithEvents InformationSeparator2 As System.Windows.Forms.MenuItem
+    Friend WithEvents ViewApplicationLogMenu As System.Windows.Forms.MenuItem
     Friend WithEvents GetRPinQB As System.Windows.Forms.Button
     Friend WithEvents getSRinQBBtn As System.Windows.Forms.Button
     Friend WithEvents GetCMinQBBtn As System.Windows.Forms.Button
     Friend WithEvents getInvinQBBtn As System.Windows.Forms.Button
-    Friend WithEvents MenuItem14 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem15 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem16 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem17 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem18 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem19 As System.Windows.Forms.MenuItem
+    Friend WithEvents ViewSalesLogMenu As System.Windows.Forms.MenuItem
+    Friend WithEvents ReportsMenu As System.Windows.Forms.MenuItem
+    Friend WithEvents TransactionReportMenu As System.Windows.Forms.MenuItem
+    Friend WithEvents SalesReportMenu As System.Windows.Forms.MenuItem
+    Friend WithEvents ViewSalesReceiptByRefMenu As System.Windows.Forms.MenuItem
+    Friend WithEvents ViewTransactionLogMenu As System.Windows.Forms.MenuItem
 
 End Class

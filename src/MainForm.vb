@@ -32,9 +32,9 @@ Public Class MainForm
     End Sub
 
     ''' <summary>
-    ''' Timer1 (1000 ms) handles at most one queued event per tick.
+    ''' EventTimer (1000 ms) handles at most one queued event per tick.
     ''' </summary>
-    Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
+    Private Sub EventTimer_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EventTimer.Tick
         processEvent()
     End Sub
 
@@ -100,9 +100,9 @@ Public Class MainForm
 
         InitBtn.Enabled = False
         POSButton.Enabled = False
-        MenuItem8.Enabled = False
-        MenuItem18.Visible = False
-        MenuItem18.Text = My.Resources.ViewSRDatabyRef
+        GetSalesReceiptMenu.Enabled = False
+        ViewSalesReceiptByRefMenu.Visible = False
+        ViewSalesReceiptByRefMenu.Text = My.Resources.ViewSRDatabyRef
         SubscribeMenu.Enabled = False
         SettingsBtn.Enabled = True
         SettingsBtn.BackColor = Color.FromName(My.Resources.Main_SettingsBtnBackColor)
@@ -216,15 +216,15 @@ Public Class MainForm
                     MsgBox(My.Resources.InvalidQuickBooksVersion, MsgBoxStyle.Critical)
                     writeCommentToCurrentLog(My.Resources.InvalidQuickBooksVersion)
                 Else
-                    MenuItem8.Visible = True
-                    MenuItem8.Enabled = True
+                    GetSalesReceiptMenu.Visible = True
+                    GetSalesReceiptMenu.Enabled = True
                     qbFoundAndOK()
                     POSButton.Enabled = True
                 End If
             End If
             ' The POS lookup-by-reference menu is shown after any POS attempt, including a failed
             ' connection.
-            MenuItem18.Visible = True
+            ViewSalesReceiptByRefMenu.Visible = True
         End If
 
 
@@ -247,12 +247,12 @@ Public Class MainForm
 
 
         ' evQ is created only once. Later calls, for example from a QBDConnected event, reuse it.
-        ' Timer1 polling starts only if StartEventTracking succeeded.
+        ' EventTimer polling starts only if StartEventTracking succeeded.
         If evQ Is Nothing Then
             Try
                 evQ = New QBAMerchantHandler.EventhandlerClass
                 evQ.StartEventTracking()
-                Timer1.Enabled = True
+                EventTimer.Enabled = True
             Catch ex As Exception
                 MsgBox(My.Resources.CannotStartQuickBooksNotificationsPleaseConsultTheGuidelinesOrContactSupport, MsgBoxStyle.Critical)
                 writeCommentToCurrentLog("Cannot Start EventHandler. " & vbCrLf & ex.Message.ToString)
@@ -332,7 +332,7 @@ Public Class MainForm
     Public Sub oemApplication(ByVal aName As String)
         oemName = aName
         If Not aName Is String.Empty Then
-            MenuItem9.Visible = False
+            SupportMenu.Visible = False
         End If
 
         SelectQBBtn.Text = My.Resources.ConnectToQuickBooks
@@ -864,7 +864,7 @@ Public Class MainForm
 
     End Sub
 
-    Private Sub ManualPayment_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ManulPayMenu.Click
+    Private Sub ManualPayment_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ManualPayMenu.Click
         openVirtualTerminal()
     End Sub
 
@@ -896,7 +896,7 @@ Public Class MainForm
         lastQBTxID = ""
     End Sub
 
-    Private Sub MenuItem4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem4.Click
+    Private Sub AboutMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AboutMenu.Click
         Dim aboutForm As New AboutBox()
         If Not qbAccess Is Nothing Then
             aboutForm.QBInfo = qbAccess.QBInfo
@@ -905,20 +905,20 @@ Public Class MainForm
     End Sub
 
 
-    Private Sub MenuItem5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem5.Click
+    Private Sub RegisterMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RegisterMenu.Click
         pSec.register()
     End Sub
 
-    Private Sub MenuItem6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem6.Click
+    Private Sub UnregisterMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UnregisterMenu.Click
         pSec.unregister()
     End Sub
 
-    Private Sub MenuItem7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem7.Click
+    Private Sub HelpMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpMenu.Click
         openHelpFile()
 
     End Sub
 
-    Private Sub MenuItem2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem2.Click
+    Private Sub SettingsMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SettingsMenu.Click
         openSettingsDialog()
     End Sub
 
@@ -1093,7 +1093,7 @@ Public Class MainForm
         End If
     End Sub
 
-    Private Sub MenuItem8_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem8.Click
+    Private Sub GetSalesReceiptMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GetSalesReceiptMenu.Click
         processPOSSalesreceipt()
     End Sub
 
@@ -1151,7 +1151,7 @@ Public Class MainForm
         viewCurrentLogFile()
     End Sub
 
-    Private Sub MenuItem9_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem9.Click
+    Private Sub SupportMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SupportMenu.Click
         Dim SupportForm As New SupportDialog
         SupportForm.myparent = Me
         SupportForm.BringToFront()
@@ -1159,7 +1159,7 @@ Public Class MainForm
 
     End Sub
 
-    Private Sub MenuItem10_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem10.Click
+    Private Sub ViewApplicationLogMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ViewApplicationLogMenu.Click
         Dim datestr As String = Date.Now.ToString("yyyyMMdd")
         datestr = getDateMonth("commonlog.txt")
 
@@ -1198,7 +1198,7 @@ Public Class MainForm
         Return datestr
     End Function
 
-    Private Sub MenuItem14_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem14.Click
+    Private Sub ViewSalesLogMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ViewSalesLogMenu.Click
         Dim datestr As String = Date.Now.ToString("yyyyMMdd")
         datestr = getDateMonth("saleslog.txt")
 
@@ -1216,7 +1216,7 @@ Public Class MainForm
         End Try
     End Sub
 
-    Private Sub MenuItem16_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem16.Click
+    Private Sub TransactionReportMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TransactionReportMenu.Click
         ' The stylesheet is loaded by a relative path, while the log and report use
         ' getAppDirectory. Any failure, including a missing stylesheet, is reported as a missing
         ' log. The report file is overwritten on each run.
@@ -1240,7 +1240,7 @@ Public Class MainForm
         End Try
     End Sub
 
-    Private Sub MenuItem17_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem17.Click
+    Private Sub SalesReportMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SalesReportMenu.Click
         Dim t As New XslCompiledTransform
         Dim sw As New StringWriter
         Try
@@ -1261,7 +1261,7 @@ Public Class MainForm
         End Try
     End Sub
 
-    Private Sub MenuItem18_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem18.Click
+    Private Sub ViewSalesReceiptByRefMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ViewSalesReceiptByRefMenu.Click
         ' A cancelled or empty InputBox ends the lookup, and nothing is shown when no field was
         ' found.
         Dim refNum As String = InputBox(My.Resources.EnterReferenceNumber)
@@ -1305,7 +1305,7 @@ Public Class MainForm
         ppd.ShowDialog()
     End Sub
 
-    Private Sub MenuItem19_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem19.Click
+    Private Sub ViewTransactionLogMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ViewTransactionLogMenu.Click
         viewLogFile()
     End Sub
 End Class

@@ -57,7 +57,7 @@ Public Class InformationTests
                               reg.TextBox1.Text = "T01-ABC7-" & Hex(minutes)
                               reg.Button1.PerformClick()
                           End Sub
-            Ui.Run(Sub() main.MenuItem5.PerformClick())
+            Ui.Run(Sub() main.RegisterMenu.PerformClick())
             Assert.Contains(Messages, Function(m) m.StartsWith("EXCEPTION Cannot connect"))
             Assert.EndsWith(" (Trial)", main.Text)
             Assert.Equal("", main.pSec.regKey)
@@ -70,7 +70,7 @@ Public Class InformationTests
                               Next
                               f.AcceptButton.PerformClick()
                           End Sub
-            Ui.Run(Sub() main.MenuItem6.PerformClick())
+            Ui.Run(Sub() main.UnregisterMenu.PerformClick())
             Assert.Contains(Messages, Function(m) m.StartsWith("EXCEPTION Cannot connect"))
             Assert.EndsWith(" (Trial)", main.Text)
         Finally
@@ -82,7 +82,7 @@ Public Class InformationTests
     Public Sub SupportRequestChecksTheAddressAndTheDescriptionBeforeSending()
         Dim main = StartMain()
         Try
-            main.MenuItem9.PerformClick()
+            main.SupportMenu.PerformClick()
             Dim support = Application.OpenForms.OfType(Of GarvoLor.SupportDialog)().Single()
             support.emailadr.Text = "not an address"
             support.Text1.Text = "The card form does not open."

@@ -240,8 +240,8 @@ Public Class QuickBooksTests
             SelectQB(main, "Point of Sale")
             Assert.Equal("QBPOSV7.0R3.1", main.qbAccess.QBInfo)
             Assert.True(main.POSButton.Enabled)
-            Assert.True(main.MenuItem8.Enabled)
-            Assert.True(main.MenuItem18.Visible)
+            Assert.True(main.GetSalesReceiptMenu.Enabled)
+            Assert.True(main.ViewSalesReceiptByRefMenu.Visible)
 
             Ui.OnDialog = Sub(f)
                               For Each c As Control In f.Controls
@@ -250,7 +250,7 @@ Public Class QuickBooksTests
                               f.AcceptButton.PerformClick()
                           End Sub
             Ui.Run(Sub()
-                       main.MenuItem18.PerformClick()
+                       main.ViewSalesReceiptByRefMenu.PerformClick()
                        Pump(300)
                    End Sub)
             Assert.Contains(Messages, Function(m) m.Contains("Cashier: Sam") And m.Contains("Total: 11.10"))

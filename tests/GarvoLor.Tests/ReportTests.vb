@@ -36,7 +36,7 @@ Public Class ReportTests
                                               shown = a.LabelVersion.Text & "|" & a.LabelQBInfo.Text
                                               f.Close()
                                           End Sub
-                            Ui.Run(Sub() main.MenuItem4.PerformClick())
+                            Ui.Run(Sub() main.AboutMenu.PerformClick())
                         End Sub
             about()
             Assert.StartsWith("Version " & GetType(GarvoLor.MainForm).Assembly.GetName().Version.ToString, shown)
@@ -57,7 +57,7 @@ Public Class ReportTests
                 File.WriteAllText(AppDir() & name, "<Transactions/>")
             Next
             Dim bolded As Date() = Nothing
-            Pick(main.MenuItem16, Day, Sub(cal) bolded = cal.BoldedDates)
+            Pick(main.TransactionReportMenu, Day, Sub(cal) bolded = cal.BoldedDates)
             Assert.Equal({New Date(2024, 3, 2), Day}, bolded.OrderBy(Function(d) d).ToArray())
         Finally
             main.Close()
@@ -68,14 +68,14 @@ Public Class ReportTests
     Public Sub TheLogViewsOpenThePickedDaysLogOrSayItIsNotYetAvailable()
         Dim main As GarvoLor.MainForm = StartMain()
         Try
-            Pick(main.MenuItem19, Day)
-            Pick(main.MenuItem10, Day)
-            Pick(main.MenuItem16, Day)
-            Pick(main.MenuItem17, Day)
+            Pick(main.ViewTransactionLogMenu, Day)
+            Pick(main.ViewApplicationLogMenu, Day)
+            Pick(main.TransactionReportMenu, Day)
+            Pick(main.SalesReportMenu, Day)
             Assert.Equal({"Transaction log not yet available.", "Log not yet available.", "Transaction log not yet available.", "Sales log not yet available."}, Messages.ToArray())
             ' Today has the log of the start; opening it names that day's file.
             Messages.Clear()
-            Pick(main.MenuItem10, Date.Today)
+            Pick(main.ViewApplicationLogMenu, Date.Today)
             Assert.Contains(Messages, Function(m) m.EndsWith(Date.Today.ToString("yyyyMMdd") & "commonlog.txt"))
         Finally
             main.Close()
@@ -98,14 +98,14 @@ Public Class ReportTests
             sale("Customer") = "Charles Babbage"
             GarvoLor.common.appendLogEntry("20240314saleslog.xml", "Sales", "Sale", sale)
 
-            Pick(main.MenuItem16, Day)
+            Pick(main.TransactionReportMenu, Day)
             Dim html As String = File.ReadAllText(AppDir() & "Transactionreport.html")
             For Each s As String In {"<th>Provider</th>", "<th>CardNumber</th>", "<td>AB12CD</td>", "<td>12.50</td>", "<td>Ada Lovelace</td>", "<td>XXXXXXXXXXXX1111</td>"}
                 Assert.Contains(s, html)
             Next
             Assert.DoesNotContain("99.00", html)
 
-            Pick(main.MenuItem17, Day)
+            Pick(main.SalesReportMenu, Day)
             html = File.ReadAllText(AppDir() & "salesreport.html")
             Assert.Contains("Sales Report", html)
             Assert.Equal(3, html.Split({"<tr>"}, StringSplitOptions.None).Length - 1)
