@@ -8,7 +8,7 @@ Imports System.Runtime.Serialization.Formatters.Soap
 Public Class MainForm
     Inherits System.Windows.Forms.Form
 
-    Dim evQ
+    Dim evQ As QBAMerchantHandler.EventhandlerClass
     Public WithEvents qbAccess As qbAccessViaQBxml
     ''' <summary>
     ''' Holds the TxnID of the last handled or charged transaction; it is cleared by ResetTimer or
@@ -277,7 +277,7 @@ Public Class MainForm
         Dim companyDoc As XmlDocument = qbAccess.getCompany()
         Try
             ' A missing IsSampleCompany node, or a failed company query, throws and is treated as
-            ' a sample company. That closes the connection at 202.
+            ' a sample company. enableQBD then closes the connection.
             If companyDoc.SelectSingleNode("//CompanyRet/IsSampleCompany").InnerText.ToLower = "true" Then
                 Dim myWarning As String = My.Resources.YouAreUsingAQuickBooksSampleCompanyFile & vbCrLf & My.Resources.ThereIsNOTransferOfInformationFromQuickBooksAvailable & vbCrLf & My.Resources.PleaseUseAREALCompanyFile
                 writeCommentToCurrentLog(myWarning)
@@ -397,10 +397,8 @@ Public Class MainForm
 
 
     Private Sub processEvent()
-        Dim myEventXML As String = String.Empty
-        ' evQ is late bound, so GetEvent is resolved at run time. An empty or missing event ends
-        ' this tick without any work.
-        myEventXML = CStr(evQ.GetEvent)
+        ' An empty event ends this tick without any work.
+        Dim myEventXML As String = evQ.GetEvent
         If myEventXML = "" Then Exit Sub
         Try
             Dim myEventDoc As New XmlDocument
@@ -625,9 +623,9 @@ Public Class MainForm
                             myEventNode = myEventDoc.SelectSingleNode("//RefNumber")
                             Dim refNumStr As String = myEventNode.InnerText
                             Dim invoiceDoc As XmlDocument = qbAccess.getInvoice(qbTxId)
-                            Dim txerms As XmlNode = invoiceDoc.SelectSingleNode("//TermsRef/FullName")
-                            If Not txerms Is Nothing Then
-                                If Not txerms.InnerText = "Recurring Billing" Then
+                            Dim txTerms As XmlNode = invoiceDoc.SelectSingleNode("//TermsRef/FullName")
+                            If Not txTerms Is Nothing Then
+                                If Not txTerms.InnerText = "Recurring Billing" Then
                                     writeCommentToCurrentLog("Event not accepted " & myEventType & "TXID: " & qbTxId & " OP: " & myEventOP)
                                     If Not myTxAllowed.ToLower.Contains("select invoice") Then Exit Sub
                                 End If
@@ -641,7 +639,7 @@ Public Class MainForm
                             ccf.Show()
                             ccf.enableMSR()
                             ccf.initInvoice(invoiceDoc, customerDoc)
-                            If (Not txerms Is Nothing) AndAlso txerms.InnerText = "Recurring Billing" Then
+                            If (Not txTerms Is Nothing) AndAlso txTerms.InnerText = "Recurring Billing" Then
                                 ccf.enableRecurringBilling()
                             End If
                         Catch ex As Exception
@@ -872,8 +870,7 @@ Public Class MainForm
 
     ''' <summary>
     ''' After a successful charge, the charged TxnID is kept for ResetTimer's 15000 ms. During that
-    ''' time an event for the same TxnID is dropped at 356, and a payment applied to that invoice is
-    ''' dropped at 439.
+    ''' time processEvent drops an event for the same TxnID, and a payment applied to that invoice.
     ''' </summary>
     Private Sub ccf_aNetTxComplete(ByVal qbTxID As String) Handles ccf.aNetTxComplete
         lastQBTxID = qbTxID
@@ -961,12 +958,12 @@ Public Class MainForm
         Else
             Dim sf As New SoapFormatter
 
-            Dim crytographer As New Cryptographer(New System.Security.Cryptography.RijndaelManaged)
+            Dim cryptographer As New Cryptographer(New System.Security.Cryptography.RijndaelManaged)
             Dim strDecryptedSettings As String
             Dim strFileContents As String
             Try
                 strFileContents = My.Computer.FileSystem.ReadAllText(getAppDirectory() & "QBAMSettings.dat")
-                strDecryptedSettings = crytographer.Decrypt(strFileContents)
+                strDecryptedSettings = cryptographer.Decrypt(strFileContents)
                 Dim mstr As New IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes(strDecryptedSettings))
 
                 Settings = DirectCast(sf.Deserialize(mstr), System.Collections.Specialized.ListDictionary)
@@ -1004,8 +1001,7 @@ Public Class MainForm
     End Sub
 
     Private Sub viewLogFile()
-        Dim datestr As String = Date.Now.ToString("yyyyMMdd")
-        datestr = getDateMonth("transactionlog.xml")
+        Dim datestr As String = getDateMonth("transactionlog.xml")
 
         Dim filename As String = getAppDirectory() & datestr & "transactionlog.xml"
         If Not My.Computer.FileSystem.FileExists(filename) Then
@@ -1075,7 +1071,6 @@ Public Class MainForm
         e.Graphics.DrawLine(myPen, ProcessPaymentBtn.Location + p1, ViewLogBtn.Location + p0)
         e.Graphics.DrawLine(myPen, ManualPaymentBtn.Location + p1, ProcessPaymentBtn.Location + p0)
         myPen.Width = 1.5
-        myPen.DashStyle = Drawing.Drawing2D.DashStyle.DashDot
         myPen.DashStyle = Drawing.Drawing2D.DashStyle.DashDot
         Dim p3 As Point
         p3 = New Point(SettingsBtn.Location.X + p1.X, ManualPaymentBtn.Location.Y + p0.Y)
@@ -1160,8 +1155,7 @@ Public Class MainForm
     End Sub
 
     Private Sub ViewApplicationLogMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ViewApplicationLogMenu.Click
-        Dim datestr As String = Date.Now.ToString("yyyyMMdd")
-        datestr = getDateMonth("commonlog.txt")
+        Dim datestr As String = getDateMonth("commonlog.txt")
 
         Dim filename As String = getAppDirectory() & datestr & "commonlog.txt"
         If Not My.Computer.FileSystem.FileExists(filename) Then
@@ -1190,17 +1184,14 @@ Public Class MainForm
     End Sub
 
     Private Function getDateMonth(ByVal filter As String) As String
-        Dim datestr As String = Date.Now.ToString("yyyyMMdd")
         Dim DateMonthSelect As New DateMonthDialog
         DateMonthSelect.displayBoldDates(getAppDirectory, filter)
         DateMonthSelect.ShowDialog()
-        datestr = DateMonthSelect.selectedDate.ToString("yyyyMMdd")
-        Return datestr
+        Return DateMonthSelect.selectedDate.ToString("yyyyMMdd")
     End Function
 
     Private Sub ViewSalesLogMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ViewSalesLogMenu.Click
-        Dim datestr As String = Date.Now.ToString("yyyyMMdd")
-        datestr = getDateMonth("saleslog.txt")
+        Dim datestr As String = getDateMonth("saleslog.txt")
 
         Dim filename As String = getAppDirectory() & datestr & "saleslog.txt"
         If Not My.Computer.FileSystem.FileExists(filename) Then
@@ -1221,12 +1212,10 @@ Public Class MainForm
         ' getAppDirectory. Any failure, including a missing stylesheet, is reported as a missing
         ' log. The report file is overwritten on each run.
         Dim t As New XslCompiledTransform
-        Dim sw As New StringWriter
         Try
 
             t.Load("transactionreport.xsl")
-            Dim datestr As String = Date.Now.ToString("yyyyMMdd")
-            datestr = getDateMonth("transactionlog.xml")
+            Dim datestr As String = getDateMonth("transactionlog.xml")
             t.Transform(getAppDirectory() & datestr & "transactionlog.xml", getAppDirectory() & "Transactionreport.html")
         Catch ex As Exception
             MsgBox(My.Resources.TransactionLogNotYetAvailable, MsgBoxStyle.Exclamation, My.Resources.ProblemMessage)
@@ -1242,11 +1231,9 @@ Public Class MainForm
 
     Private Sub SalesReportMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SalesReportMenu.Click
         Dim t As New XslCompiledTransform
-        Dim sw As New StringWriter
         Try
 
-            Dim datestr As String = Date.Now.ToString("yyyyMMdd")
-            datestr = getDateMonth("saleslog.xml")
+            Dim datestr As String = getDateMonth("saleslog.xml")
             t.Load("salesreport.xsl")
             t.Transform(getAppDirectory() & datestr & "saleslog.xml", getAppDirectory() & "salesreport.html")
         Catch ex As Exception

@@ -78,8 +78,8 @@ Public Class Settings
         Dim fileName As String = getAppDirectory() & "QBAMSettings.dat"
         If Not My.Computer.FileSystem.FileExists(fileName) Then Return New ListDictionary
         Try
-            Dim crytographer As New Cryptographer(New System.Security.Cryptography.RijndaelManaged)
-            Dim decrypted As String = crytographer.Decrypt(My.Computer.FileSystem.ReadAllText(fileName))
+            Dim cryptographer As New Cryptographer(New System.Security.Cryptography.RijndaelManaged)
+            Dim decrypted As String = cryptographer.Decrypt(My.Computer.FileSystem.ReadAllText(fileName))
             Dim sf As New SoapFormatter
             Return DirectCast(sf.Deserialize(New IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes(decrypted))), ListDictionary)
         Catch ex As Exception
@@ -106,9 +106,9 @@ Public Class Settings
         Dim ms As New IO.MemoryStream
         Dim sf As New SoapFormatter
         sf.Serialize(ms, settings)
-        Dim crytographer As New Cryptographer(New System.Security.Cryptography.RijndaelManaged)
+        Dim cryptographer As New Cryptographer(New System.Security.Cryptography.RijndaelManaged)
         IO.File.WriteAllText(getAppDirectory() & "QBAMSettings.dat", _
-            crytographer.Encrypt(System.Text.Encoding.UTF8.GetString(ms.ToArray())))
+            cryptographer.Encrypt(System.Text.Encoding.UTF8.GetString(ms.ToArray())))
         DialogResult = DialogResult.OK
     End Sub
 
