@@ -19,7 +19,7 @@ Public Class qbAccessViaQBxml
     ''' </summary>
     Public qbXMLRP As Object ' will be either QBPOSXMLRPLib.RequestProcessorClass() or QBXMLRP2Lib.RequestProcessor2Class()
     Public ticket As String ' a session ticket returned by QBPOS or QBD
-    Public addRequest As String
+    Public requestHeader As String
     Public SupportedQBXMLVersion As String ' Actually the version of QBD that is used to talk to QBD
     Public qbPOSWorkstation As Integer = 0 ' Indicates the qbPOS station. Usually set to 0 for standalone version
 
@@ -42,9 +42,9 @@ Public Class qbAccessViaQBxml
         ' the caller gets a QBException.
         openConnection() ' Make sure connection is stablished
 
-        ' addRequest is set by the openConnection methods and holds the XML and version header for
+        ' requestHeader is set by the openConnection methods and holds the XML and version header for
         ' the current product. The request body must start at its root element.
-        requestxml = addRequest & requestxml ' Add the beginning of the request to the XML
+        requestxml = requestHeader & requestxml ' Add the beginning of the request to the XML
 
         ' The log file name carries the current day, so requests and results go to one file per
         ' day.
@@ -97,12 +97,12 @@ Public Class qbAccessViaQBxml
         End Try
         Dim respnode As XmlElement
 
-        Dim rqone As String = "//QBXMLMsgsRs" ' Response of Quickbooks to QBD Requests
+        Dim msgsRsPath As String = "//QBXMLMsgsRs" ' Response of Quickbooks to QBD Requests
         If qbType = "QBPOS" Then ' If QBPOS, the response will be "QBPOSXMLMsgsRs"
-            rqone = "//QBPOSXMLMsgsRs" ' Response of Quickbooks to QBPOS Requests
+            msgsRsPath = "//QBPOSXMLMsgsRs" ' Response of Quickbooks to QBPOS Requests
         End If
 
-        respnode = dom.SelectSingleNode(rqone)
+        respnode = dom.SelectSingleNode(msgsRsPath)
         If respnode Is Nothing Then ' invalid request. Maybe customer sets limited permission preventing request processing ?
             RaiseEvent QBEvent("InvalidQBXML Request: " & responseXML)
             Return "Somehow invalid QXBML request"
@@ -159,8 +159,8 @@ Public Class qbAccessViaQBxml
             highversion = VersionSupportedArray(UBound(VersionSupportedArray))
 
             ' here we get the additional first line of the request after the query
-            addRequest = "<?xml version=""1.0"" encoding=""ISO-8859-1""?>" & vbCrLf
-            addRequest &= "<?qbposxml version=""" & highversion & """?>" & vbCrLf
+            requestHeader = "<?xml version=""1.0"" encoding=""ISO-8859-1""?>" & vbCrLf
+            requestHeader &= "<?qbposxml version=""" & highversion & """?>" & vbCrLf
 
             qbType = "QBPOS" '05/07/2008
             QBInfo = qbType & "V" & qbXMLRP.MajorVersion & "." & qbXMLRP.MinorVersion
@@ -210,16 +210,16 @@ Public Class qbAccessViaQBxml
             highversion = VersionSupportedArray(UBound(VersionSupportedArray))
 
             ' here we get the additional first line of the request after the query
-            addRequest = "<?xml version=""1.0"" encoding=""ISO-8859-1""?>" & vbCrLf
+            requestHeader = "<?xml version=""1.0"" encoding=""ISO-8859-1""?>" & vbCrLf
             If highversion = "4.1" Then highversion = "4.0" ' fix up as there is no 4.1 DTD
             ' Versions strictly between 0 and 2 get the old DOCTYPE header; all others get the
             ' qbxml processing instruction. "1.1" gives a DOCTYPE line, and "13.0" gives <?qbxml
             ' version="13.0" ?>. A prefixed entry such as "CA3.0" has Val = 0, so it also takes
             ' the processing-instruction form.
             If Val(highversion) < 2 And Val(highversion) > 0 Then
-                addRequest += "<!DOCTYPE QBXML PUBLIC '-//INTUIT//DTD QBXML QBD " & highversion & "//EN' 'http://developer.intuit.com'>" & vbCrLf
+                requestHeader += "<!DOCTYPE QBXML PUBLIC '-//INTUIT//DTD QBXML QBD " & highversion & "//EN' 'http://developer.intuit.com'>" & vbCrLf
             Else
-                addRequest += "<?qbxml version=""" & highversion & """ ?>" & vbCrLf
+                requestHeader += "<?qbxml version=""" & highversion & """ ?>" & vbCrLf
             End If
 
             qbType = "QBD"
@@ -233,25 +233,25 @@ Public Class qbAccessViaQBxml
             common.writeCommentToCurrentLog("QuickBooks connected. " & QBInfo)
             Return True
         Catch e As Exception
-            Dim sTmp As String ' noauto login
+            Dim lastArg As String ' noauto login
             Dim cmd() As String ' noauto login
 
             openConnectionQBD = False
 
-            sTmp = String.Empty
+            lastArg = String.Empty
 
             cmd = Environment.GetCommandLineArgs()
-            ' If no argument matches, sTmp ends up holding the last argument, which then fails the
+            ' If no argument matches, lastArg ends up holding the last argument, which then fails the
             ' test below. The first entry is the program path itself.
             For Each arg As String In cmd
-                sTmp = arg
-                If sTmp.ToUpper = "AUTOLOGIN" Then Exit For
+                lastArg = arg
+                If lastArg.ToUpper = "AUTOLOGIN" Then Exit For
             Next
 
             ' Automatic retry happens only when the program was started with an argument exactly
             ' equal to AUTOLOGIN (case-insensitive) and the error is one of these three numbers.
             ' Any other failure shows the error and closes what was opened.
-            If sTmp.ToUpper = "AUTOLOGIN" And (Err.Number = -2147220472 Or Err.Number = -2147220457 Or Err.Number = -2147220458) Then
+            If lastArg.ToUpper = "AUTOLOGIN" And (Err.Number = -2147220472 Or Err.Number = -2147220457 Or Err.Number = -2147220458) Then
                 ' What was opened is closed; the retry opens a new connection.
                 If Len(ticket) = 0 Then qbXMLRP.CloseConnection() Else closeConnection("QBD Retry " & e.Message.ToString)
                 qbtimer.Interval = 10000
@@ -336,20 +336,19 @@ Public Class qbAccessViaQBxml
             Exit Sub
         End Try
 
-        Dim highversion As String = "3.0"
-        highversion = supportedVersions(UBound(supportedVersions))
+        Dim subscriptionVersion As String = supportedVersions(UBound(supportedVersions))
 
         Dim i As Integer
-        Dim checkoww As Boolean = False
+        Dim ownEventsSupported As Boolean = False
         For i = LBound(supportedVersions) To UBound(supportedVersions)
 
             ' DeliverOwnEvents is added only when the list holds an exact "4.0", "CA4.0" or
             ' "UK4.0" entry. Otherwise the element is left out of the request.
             If supportedVersions(i) = "4.0" Or supportedVersions(i) = "CA4.0" Or supportedVersions(i) = "UK4.0" Then
-                checkoww = True
+                ownEventsSupported = True
             End If
         Next
-        If checkoww Then ' version 4.0 or higher
+        If ownEventsSupported Then ' version 4.0 or higher
             ' Appended after DeliveryPolicy and before TxnEventSubscription. qbXML checks element
             ' order, so keep this position.
             common.AddSimpleElement(doc, qbxmlsubscription, "DeliverOwnEvents", "false")
@@ -384,10 +383,10 @@ Public Class qbAccessViaQBxml
 
         common.AddSimpleElement(doc, docCompanyFileEventSubs, "CompanyFileEventOperation", "Close")
 
-        ' Built by hand instead of with addRequest, because ProcessSubscription is called directly
+        ' Built by hand instead of with requestHeader, because ProcessSubscription is called directly
         ' and never goes through sendQBRequest. The version is the last entry of
         ' QBXMLVersionsForSubscription.
-        Dim s As String = "<?xml version=""1.0""?>" + vbCrLf + "<?qbxml version=""" + highversion + """?>" + vbCrLf + doc.InnerXml
+        Dim s As String = "<?xml version=""1.0""?>" + vbCrLf + "<?qbxml version=""" + subscriptionVersion + """?>" + vbCrLf + doc.InnerXml
 
         Try
             ' Ends the current session and connection. The subscription goes over a fresh
@@ -1211,8 +1210,7 @@ Public Class qbAccessViaQBxml
 
         ' Same add-then-modify pair as in modAnetAuthField, but in the POS message set. The txnid
         ' argument goes into ListObjRef/ListID here.
-        Dim newrequest As String = request
-        newrequest = newrequest.Replace("DataExtMod", "DataExtAdd")
+        Dim newrequest As String = request.Replace("DataExtMod", "DataExtAdd")
         Try
             resp = sendQBRequest(newrequest)
             msg = ParseResponseXML(resp)
@@ -1270,8 +1268,7 @@ Public Class qbAccessViaQBxml
         ' this also turns DataExtModRq into DataExtAddRq. Then the batch is sent unchanged. The
         ' add pass creates values that don't exist yet and the modify pass overwrites those that
         ' do, so one request of each pair is expected to fail. Both results are ignored.
-        Dim newrequest As String = request
-        newrequest = newrequest.Replace("DataExtMod", "DataExtAdd")
+        Dim newrequest As String = request.Replace("DataExtMod", "DataExtAdd")
 
         Try
             resp = sendQBRequest(newrequest)
@@ -1336,11 +1333,9 @@ Public Class qbAccessViaQBxml
 
         request &= "</QBXMLMsgsRq></QBXML>"
 
-        Dim newrequest As String = request
-
         ' Add-then-modify again, so the four ARB values end up set whether or not they existed
         ' before.
-        newrequest = newrequest.Replace("DataExtMod", "DataExtAdd")
+        Dim newrequest As String = request.Replace("DataExtMod", "DataExtAdd")
 
         Try
             Dim resp As String = sendQBRequest(newrequest)
@@ -1429,8 +1424,7 @@ Public Class qbAccessViaQBxml
     End Function
 
     Public Function GetPOSSalesreceipt(ByVal minutesBack As Integer) As XmlDocument
-        Dim time As DateTime = DateAndTime.Now
-        Dim lookbackTime As DateTime = time.Subtract(TimeSpan.FromMinutes(minutesBack))
+        Dim lookbackTime As DateTime = DateAndTime.Now.Subtract(TimeSpan.FromMinutes(minutesBack))
 
         ' Local time, to the minute, with no seconds and no offset. With minutesBack = 30 at 14:05
         ' this gives "T13:35". At 00:10 the date also moves to the previous day, because both
@@ -1505,8 +1499,7 @@ Public Class qbAccessViaQBxml
 
     Public Function GetLastSalesreceipt(ByVal minutesBack As Integer) As XmlDocument
 
-        Dim time As DateTime = DateAndTime.Now
-        Dim lookbackTime As DateTime = time.Subtract(TimeSpan.FromMinutes(minutesBack))
+        Dim lookbackTime As DateTime = DateAndTime.Now.Subtract(TimeSpan.FromMinutes(minutesBack))
 
         Dim lookbackdate As String = lookbackTime.Year.ToString & "-" & Format(lookbackTime.Month, "00") & "-" & Format(lookbackTime.Day, "00")
         Dim lookbackHour As String = "T" & Format(lookbackTime.Hour, "00") & ":" & Format(lookbackTime.Minute, "00")
@@ -1542,8 +1535,7 @@ Public Class qbAccessViaQBxml
 
     Public Function GetLastReceivePayment(ByVal minutesBack As Integer) As XmlDocument
 
-        Dim time As DateTime = DateAndTime.Now
-        Dim lookbackTime As DateTime = time.Subtract(TimeSpan.FromMinutes(minutesBack))
+        Dim lookbackTime As DateTime = DateAndTime.Now.Subtract(TimeSpan.FromMinutes(minutesBack))
 
         Dim lookbackdate As String = lookbackTime.Year.ToString & "-" & Format(lookbackTime.Month, "00") & "-" & Format(lookbackTime.Day, "00")
         Dim lookbackHour As String = "T" & Format(lookbackTime.Hour, "00") & ":" & Format(lookbackTime.Minute, "00")
@@ -1579,8 +1571,7 @@ Public Class qbAccessViaQBxml
 
 
     Public Function GetLastCreditMemo(ByVal minutesBack As Integer) As XmlDocument
-        Dim time As DateTime = DateAndTime.Now
-        Dim lookbackTime As DateTime = time.Subtract(TimeSpan.FromMinutes(minutesBack))
+        Dim lookbackTime As DateTime = DateAndTime.Now.Subtract(TimeSpan.FromMinutes(minutesBack))
 
         Dim lookbackdate As String = lookbackTime.Year.ToString & "-" & Format(lookbackTime.Month, "00") & "-" & Format(lookbackTime.Day, "00")
         Dim lookbackHour As String = "T" & Format(lookbackTime.Hour, "00") & ":" & Format(lookbackTime.Minute, "00")
@@ -1614,8 +1605,7 @@ Public Class qbAccessViaQBxml
     End Function
 
     Public Function GetLastTransactions(ByVal minutesBack As Integer) As XmlDocument
-        Dim time As DateTime = DateAndTime.Now
-        Dim lookbackTime As DateTime = time.Subtract(TimeSpan.FromMinutes(minutesBack))
+        Dim lookbackTime As DateTime = DateAndTime.Now.Subtract(TimeSpan.FromMinutes(minutesBack))
 
         Dim lookbackdate As String = lookbackTime.Year.ToString & "-" & Format(lookbackTime.Month, "00") & "-" & Format(lookbackTime.Day, "00")
         Dim lookbackHour As String = "T" & Format(lookbackTime.Hour, "00") & ":" & Format(lookbackTime.Minute, "00")
