@@ -72,7 +72,7 @@ Public Class ProcessBatchPayments
 
     Private Sub showHPSEntry()
         Me.ProcessButton.Enabled = True
-        Dim fileSrStr As CryptoStream
+        Dim cryptStrm As CryptoStream
 
         Dim fnm As String = Me.ListBox1.Text
         If fnm <> String.Empty Then Me.Label1.Text = String.Empty
@@ -95,16 +95,16 @@ Public Class ProcessBatchPayments
 
             ' Read the file from disk. 
             ' Create the decryptor object.
-            Dim m_DES As New RijndaelManaged
+            Dim rijndael As New RijndaelManaged
 
             ' Set the decryptor to have the same key and vector as the encryptor.
-            m_DES.Key = common.bkey
-            m_DES.IV = common.biv
+            rijndael.Key = common.bkey
+            rijndael.IV = common.biv
 
-            Dim desDecrypt As ICryptoTransform = m_DES.CreateDecryptor(m_DES.Key, m_DES.IV)
+            Dim decryptor As ICryptoTransform = rijndael.CreateDecryptor(rijndael.Key, rijndael.IV)
 
-            fileSrStr = New CryptoStream(fileStrm, desDecrypt, CryptoStreamMode.Read)
-            objInf = DirectCast(formatter.Deserialize(fileSrStr), NameValueCollection)
+            cryptStrm = New CryptoStream(fileStrm, decryptor, CryptoStreamMode.Read)
+            objInf = DirectCast(formatter.Deserialize(cryptStrm), NameValueCollection)
             If objInf.Get("__objxml") IsNot Nothing Then
                 srXml = New XmlDocument()
                 srXml.LoadXml(objInf.Get("__objxml"))
@@ -131,14 +131,14 @@ Public Class ProcessBatchPayments
             Console.WriteLine("Failed to deserialize. Reason: " + e1.Message)
             Throw
         Finally
-            fileSrStr.Close()
+            cryptStrm.Close()
             fileStrm.Close()
         End Try
     End Sub
 
     Private Sub showAnetEntry()
         Me.ProcessButton.Enabled = True
-        Dim fileSrStr As CryptoStream
+        Dim cryptStrm As CryptoStream
 
         Dim fnm As String = Me.ListBox1.Text
         If fnm <> String.Empty Then Me.Label1.Text = String.Empty
@@ -161,16 +161,16 @@ Public Class ProcessBatchPayments
 
             ' Read the file from disk. 
             ' Create the decryptor object.
-            Dim m_DES As New RijndaelManaged
+            Dim rijndael As New RijndaelManaged
 
             ' Set the decryptor to have the same key and vector as the encryptor.
-            m_DES.Key = common.bkey
-            m_DES.IV = common.biv
+            rijndael.Key = common.bkey
+            rijndael.IV = common.biv
 
-            Dim desDecrypt As ICryptoTransform = m_DES.CreateDecryptor(m_DES.Key, m_DES.IV)
+            Dim decryptor As ICryptoTransform = rijndael.CreateDecryptor(rijndael.Key, rijndael.IV)
 
-            fileSrStr = New CryptoStream(fileStrm, desDecrypt, CryptoStreamMode.Read)
-            objInf = DirectCast(formatter.Deserialize(fileSrStr), NameValueCollection)
+            cryptStrm = New CryptoStream(fileStrm, decryptor, CryptoStreamMode.Read)
+            objInf = DirectCast(formatter.Deserialize(cryptStrm), NameValueCollection)
             If objInf.Get("__objxml") IsNot Nothing Then
                 srXml = New XmlDocument()
                 srXml.LoadXml(objInf.Get("__objxml"))
@@ -199,7 +199,7 @@ Public Class ProcessBatchPayments
             Console.WriteLine("Failed to deserialize. Reason: " + e1.Message)
             Throw
         Finally
-            fileSrStr.Close()
+            cryptStrm.Close()
             fileStrm.Close()
         End Try
     End Sub
@@ -237,11 +237,10 @@ Public Class ProcessBatchPayments
         Dim xmlResp As New XmlDocument
         Try
             Dim request As HttpWebRequest = WebRequest.Create(Me.Settings.Item("HPSServer"))
-            Dim data As String = datastring
             request.Method = "POST"
             request.ContentType = "application/x-www-form-urlencoded"
             request.UserAgent = "QBAM"
-            Dim byteArray As Byte() = Encoding.GetEncoding("utf-8").GetBytes(data)
+            Dim byteArray As Byte() = Encoding.GetEncoding("utf-8").GetBytes(datastring)
             request.ContentLength = byteArray.Length
             Dim dataStream As Stream = request.GetRequestStream()
             dataStream.Write(byteArray, 0, byteArray.Length)
@@ -307,11 +306,10 @@ Public Class ProcessBatchPayments
 
     Private Sub processAnet()
 
-        Dim success As Boolean = False
+        Dim declined As Boolean = False
 
         Dim responseVals() As String
         Dim errorString As String
-        Dim client As New WebClient()
 
         Try
             Me.Label1.Text = My.Resources.SendingRequest
@@ -319,22 +317,21 @@ Public Class ProcessBatchPayments
 
             objInf.Set("x_test_request", Settings.Item("TestCheck").ToString())
 
-            Dim responseStr As String = String.Empty
-            Dim key As [String] = [String].Empty
-            Dim value As [String] = [String].Empty
+            Dim datastring As String = String.Empty
+            Dim key As String = String.Empty
+            Dim value As String = String.Empty
 
             For Each key In objInf
                 value = objInf.Item(key)
-                responseStr = responseStr & key & "=" & HttpUtility.UrlEncode(value) & "&"
+                datastring = datastring & key & "=" & HttpUtility.UrlEncode(value) & "&"
             Next
-            responseStr = responseStr.Substring(0, responseStr.Length - 1)
+            datastring = datastring.Substring(0, datastring.Length - 1)
 
             Dim request As HttpWebRequest = WebRequest.Create(Me.Settings.Item("AuthNetServer"))
-            Dim data As String = responseStr
             request.Method = "POST"
             request.ContentType = "application/x-www-form-urlencoded"
             request.UserAgent = "QBAM"
-            Dim requestDataBytes As Byte() = Encoding.GetEncoding("utf-8").GetBytes(data)
+            Dim requestDataBytes As Byte() = Encoding.GetEncoding("utf-8").GetBytes(datastring)
             request.ContentLength = requestDataBytes.Length
             Dim dataStream As Stream = request.GetRequestStream()
             dataStream.Write(requestDataBytes, 0, requestDataBytes.Length)
@@ -353,25 +350,25 @@ Public Class ProcessBatchPayments
             Dim index As Integer
             index = IIf(Settings.Item("CPAccount"), 1, 0)
 
-            If responseVals(index).Trim(Char.Parse("|")) = "1" Then
-                Me.authcode = responseVals(4).Trim(Char.Parse("|"))
+            If responseVals(index).Trim("|"c) = "1" Then
+                Me.authcode = responseVals(4).Trim("|"c)
                 index = IIf(Settings.Item("CPAccount"), 7, 6)
-                Me.transid = responseVals(index).Trim(Char.Parse("|"))
+                Me.transid = responseVals(index).Trim("|"c)
                 Me.Label1.Text = "AuthCode: " + authcode + " TransID: " + transid
                 Exit Try
             Else
-                errorString = responseVals(3).Trim(Char.Parse("|")) + " (" + responseVals(2).Trim(Char.Parse("|")) + ")"
-                If responseVals(2).Trim(Char.Parse("|")) = "44" Then
+                errorString = responseVals(3).Trim("|"c) + " (" + responseVals(2).Trim("|"c) + ")"
+                If responseVals(2).Trim("|"c) = "44" Then
                     errorString = errorString & My.Resources.TheCardCodeVerificationCCVReturnedTheFollowingError
-                    errorString = errorString + common.getCVVExplain(responseVals(38).Trim(Char.Parse("|")))
+                    errorString = errorString + common.getCVVExplain(responseVals(38).Trim("|"c))
                 End If
-                If responseVals(2).Trim(Char.Parse("|")) = "45" Then
+                If responseVals(2).Trim("|"c) = "45" Then
                     If errorString.Length > 1 Then errorString = errorString + vbCrLf
                     errorString = errorString & My.Resources.TheAddressVerificationSystemAVSReturnedTheFollowingError
-                    errorString = errorString + common.getAVSExplain(responseVals(5).Trim(Char.Parse("|")))
+                    errorString = errorString + common.getAVSExplain(responseVals(5).Trim("|"c))
                 End If
                 Me.Label1.Text = errorString
-                success = True
+                declined = True
                 Exit Try
             End If
 
@@ -382,7 +379,7 @@ Public Class ProcessBatchPayments
             Cursor = Cursors.Default
         End Try
 
-        If Not success Then
+        If Not declined Then
             If Me.eventOP = "MANUAL" Then
                 'this is from create tx dialog which will have its ownn handling code
             Else
