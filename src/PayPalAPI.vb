@@ -24,11 +24,10 @@ Public Class PayPalAPI
         refund.Amount.Value = amount.ToString("0.00", Globalization.CultureInfo.InvariantCulture)
         refund.Amount.currencyID = com.paypal.soap.api.CurrencyCodeType.USD
         refund.Version = "2.0"
-        Dim invoiceReq As com.paypal.soap.api.RefundTransactionReq = New com.paypal.soap.api.RefundTransactionReq
-        invoiceReq.RefundTransactionRequest = refund
+        Dim refundReq As com.paypal.soap.api.RefundTransactionReq = New com.paypal.soap.api.RefundTransactionReq
+        refundReq.RefundTransactionRequest = refund
         Dim service As com.paypal.soap.api.PayPalAPISoapBinding = createPPInterface(API_USERNAME, API_PASSWORD, API_SIGNATURE)
-        Dim RefundResponse As com.paypal.soap.api.RefundTransactionResponseType = service.RefundTransaction(invoiceReq)
-        Return RefundResponse
+        Return service.RefundTransaction(refundReq)
     End Function
 
     Public Function DoCapture(ByVal authCode As String, ByVal amount As Single) As com.paypal.soap.api.DoCaptureResponseType
@@ -42,19 +41,17 @@ Public Class PayPalAPI
         Dim captureReq As com.paypal.soap.api.DoCaptureReq = New com.paypal.soap.api.DoCaptureReq
         captureReq.DoCaptureRequest = capture
         Dim service As com.paypal.soap.api.PayPalAPIAASoapBinding = createPPAAInterface(API_USERNAME, API_PASSWORD, API_SIGNATURE)
-        Dim captureReponse As com.paypal.soap.api.DoCaptureResponseType = service.DoCapture(captureReq)
-        Return captureReponse
+        Return service.DoCapture(captureReq)
     End Function
 
     Public Function DoVoid(ByVal authCode As String) As com.paypal.soap.api.DoVoidResponseType
-        Dim [void] As com.paypal.soap.api.DoVoidRequestType = New com.paypal.soap.api.DoVoidRequestType
-        [void].AuthorizationID = authCode
-        [void].Version = "2.0"
+        Dim void As com.paypal.soap.api.DoVoidRequestType = New com.paypal.soap.api.DoVoidRequestType
+        void.AuthorizationID = authCode
+        void.Version = "2.0"
         Dim voidReq As com.paypal.soap.api.DoVoidReq = New com.paypal.soap.api.DoVoidReq
-        voidReq.DoVoidRequest = [void]
+        voidReq.DoVoidRequest = void
         Dim service As com.paypal.soap.api.PayPalAPIAASoapBinding = createPPAAInterface(API_USERNAME, API_PASSWORD, API_SIGNATURE)
-        Dim voidReponse As com.paypal.soap.api.DoVoidResponseType = service.DoVoid(voidReq)
-        Return voidReponse
+        Return service.DoVoid(voidReq)
     End Function
 
     Public Function DoDirectPayment(ByVal sessionID As String, ByVal paymentAmount As String, ByVal buyerLastName As String, ByVal buyerFirstName As String, ByVal buyerAddress1 As String, ByVal buyerAddress2 As String, ByVal buyerCity As String, ByVal buyerState As String, ByVal buyerZipCode As String, ByVal buyerCountry As String, ByVal creditCardType As String, ByVal creditCardNumber As String, ByVal CVV2 As String, ByVal expMonth As Integer, ByVal expYear As Integer, ByVal paymentAction As com.paypal.soap.api.PaymentActionCodeType, ByVal s_address As String, ByVal s_city As String, ByVal s_name As String, ByVal s_state As String, ByVal s_zip As String, ByVal s_country As String) As com.paypal.soap.api.DoDirectPaymentResponseType
@@ -128,8 +125,7 @@ Public Class PayPalAPI
         Dim paypalReq As com.paypal.soap.api.DoDirectPaymentReq = New com.paypal.soap.api.DoDirectPaymentReq
         paypalReq.DoDirectPaymentRequest = req
         Dim service As com.paypal.soap.api.PayPalAPIAASoapBinding = createPPAAInterface(API_USERNAME, API_PASSWORD, API_SIGNATURE)
-        Dim paypalReponse As com.paypal.soap.api.DoDirectPaymentResponseType = service.DoDirectPayment(paypalReq)
-        Return paypalReponse
+        Return service.DoDirectPayment(paypalReq)
     End Function
 
     Public Function createPPAAInterface(ByVal apiUsername As String, ByVal apiPassword As String, ByVal apisignature As String) As com.paypal.soap.api.PayPalAPIAASoapBinding
@@ -141,7 +137,6 @@ Public Class PayPalAPI
 
         service.Url = API_URL
         service.RequesterCredentials = New com.paypal.soap.api.CustomSecurityHeaderType
-        service.RequesterCredentials.Credentials = New com.paypal.soap.api.UserIdPasswordType
         service.RequesterCredentials.Credentials = userIdPasswordType
         Return service
     End Function
@@ -155,8 +150,6 @@ Public Class PayPalAPI
 
         service.Url = API_URL
         service.RequesterCredentials = New com.paypal.soap.api.CustomSecurityHeaderType
-        service.RequesterCredentials.Credentials = New com.paypal.soap.api.UserIdPasswordType
-
         service.RequesterCredentials.Credentials = userIdPasswordType
 
         Return service
