@@ -24,12 +24,12 @@ Partial Class SupportDialog
         Me.Send_Button = New System.Windows.Forms.Button
         Me.Cancel_Button = New System.Windows.Forms.Button
         Me.emailadr = New System.Windows.Forms.TextBox
-        Me.Label1 = New System.Windows.Forms.Label
-        Me.Label2 = New System.Windows.Forms.Label
-        Me.Text1 = New System.Windows.Forms.TextBox
-        Me.Label3 = New System.Windows.Forms.Label
+        Me.EmailLabel = New System.Windows.Forms.Label
+        Me.DescriptionLabel = New System.Windows.Forms.Label
+        Me.DescriptionBox = New System.Windows.Forms.TextBox
+        Me.TicketLabel = New System.Windows.Forms.Label
         Me.SupTicket = New System.Windows.Forms.TextBox
-        Me.TextBox1 = New System.Windows.Forms.TextBox
+        Me.TransferNoteBox = New System.Windows.Forms.TextBox
         Me.ErrorProvider1 = New System.Windows.Forms.ErrorProvider(Me.components)
         Me.TableLayoutPanel1.SuspendLayout()
         CType(Me.ErrorProvider1, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -76,40 +76,40 @@ Partial Class SupportDialog
         Me.emailadr.Size = New System.Drawing.Size(280, 20)
         Me.emailadr.TabIndex = 1
         '
-        'Label1
+        'EmailLabel
         '
-        Me.Label1.AutoSize = True
-        Me.Label1.Location = New System.Drawing.Point(12, 39)
-        Me.Label1.Name = "Label1"
-        Me.Label1.Size = New System.Drawing.Size(122, 13)
-        Me.Label1.TabIndex = 2
-        Me.Label1.Text = "Enter your email address"
+        Me.EmailLabel.AutoSize = True
+        Me.EmailLabel.Location = New System.Drawing.Point(12, 39)
+        Me.EmailLabel.Name = "EmailLabel"
+        Me.EmailLabel.Size = New System.Drawing.Size(122, 13)
+        Me.EmailLabel.TabIndex = 2
+        Me.EmailLabel.Text = "Enter your email address"
         '
-        'Label2
+        'DescriptionLabel
         '
-        Me.Label2.AutoSize = True
-        Me.Label2.Location = New System.Drawing.Point(12, 72)
-        Me.Label2.Name = "Label2"
-        Me.Label2.Size = New System.Drawing.Size(99, 13)
-        Me.Label2.TabIndex = 3
-        Me.Label2.Text = "Problem description"
+        Me.DescriptionLabel.AutoSize = True
+        Me.DescriptionLabel.Location = New System.Drawing.Point(12, 72)
+        Me.DescriptionLabel.Name = "DescriptionLabel"
+        Me.DescriptionLabel.Size = New System.Drawing.Size(99, 13)
+        Me.DescriptionLabel.TabIndex = 3
+        Me.DescriptionLabel.Text = "Problem description"
         '
-        'Text1
+        'DescriptionBox
         '
-        Me.Text1.Location = New System.Drawing.Point(15, 88)
-        Me.Text1.Multiline = True
-        Me.Text1.Name = "Text1"
-        Me.Text1.Size = New System.Drawing.Size(405, 135)
-        Me.Text1.TabIndex = 4
+        Me.DescriptionBox.Location = New System.Drawing.Point(15, 88)
+        Me.DescriptionBox.Multiline = True
+        Me.DescriptionBox.Name = "DescriptionBox"
+        Me.DescriptionBox.Size = New System.Drawing.Size(405, 135)
+        Me.DescriptionBox.TabIndex = 4
         '
-        'Label3
+        'TicketLabel
         '
-        Me.Label3.AutoSize = True
-        Me.Label3.Location = New System.Drawing.Point(12, 13)
-        Me.Label3.Name = "Label3"
-        Me.Label3.Size = New System.Drawing.Size(77, 13)
-        Me.Label3.TabIndex = 6
-        Me.Label3.Text = "Support Ticket"
+        Me.TicketLabel.AutoSize = True
+        Me.TicketLabel.Location = New System.Drawing.Point(12, 13)
+        Me.TicketLabel.Name = "TicketLabel"
+        Me.TicketLabel.Size = New System.Drawing.Size(77, 13)
+        Me.TicketLabel.TabIndex = 6
+        Me.TicketLabel.Text = "Support Ticket"
         '
         'SupTicket
         '
@@ -118,16 +118,16 @@ Partial Class SupportDialog
         Me.SupTicket.Size = New System.Drawing.Size(280, 20)
         Me.SupTicket.TabIndex = 5
         '
-        'TextBox1
+        'TransferNoteBox
         '
-        Me.TextBox1.BorderStyle = System.Windows.Forms.BorderStyle.None
-        Me.TextBox1.Location = New System.Drawing.Point(15, 262)
-        Me.TextBox1.Multiline = True
-        Me.TextBox1.Name = "TextBox1"
-        Me.TextBox1.ReadOnly = True
-        Me.TextBox1.Size = New System.Drawing.Size(242, 38)
-        Me.TextBox1.TabIndex = 8
-        Me.TextBox1.Text = My.Resources.Resources.OKWillTransferTheLatestLogfileAndRequestResponseDataToTheEvvaTroSupportTeam
+        Me.TransferNoteBox.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.TransferNoteBox.Location = New System.Drawing.Point(15, 262)
+        Me.TransferNoteBox.Multiline = True
+        Me.TransferNoteBox.Name = "TransferNoteBox"
+        Me.TransferNoteBox.ReadOnly = True
+        Me.TransferNoteBox.Size = New System.Drawing.Size(242, 38)
+        Me.TransferNoteBox.TabIndex = 8
+        Me.TransferNoteBox.Text = My.Resources.Resources.OKWillTransferTheLatestLogfileAndRequestResponseDataToTheEvvaTroSupportTeam
         '
         'ErrorProvider1
         '
@@ -139,12 +139,12 @@ Partial Class SupportDialog
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.CancelButton = Me.Cancel_Button
         Me.ClientSize = New System.Drawing.Size(435, 315)
-        Me.Controls.Add(Me.TextBox1)
-        Me.Controls.Add(Me.Label3)
+        Me.Controls.Add(Me.TransferNoteBox)
+        Me.Controls.Add(Me.TicketLabel)
         Me.Controls.Add(Me.SupTicket)
-        Me.Controls.Add(Me.Text1)
-        Me.Controls.Add(Me.Label2)
-        Me.Controls.Add(Me.Label1)
+        Me.Controls.Add(Me.DescriptionBox)
+        Me.Controls.Add(Me.DescriptionLabel)
+        Me.Controls.Add(Me.EmailLabel)
         Me.Controls.Add(Me.emailadr)
         Me.Controls.Add(Me.TableLayoutPanel1)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
@@ -164,12 +164,12 @@ Partial Class SupportDialog
     Friend WithEvents Send_Button As System.Windows.Forms.Button
     Friend WithEvents Cancel_Button As System.Windows.Forms.Button
     Friend WithEvents emailadr As System.Windows.Forms.TextBox
-    Friend WithEvents Label1 As System.Windows.Forms.Label
-    Friend WithEvents Label2 As System.Windows.Forms.Label
-    Friend WithEvents Text1 As System.Windows.Forms.TextBox
-    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents EmailLabel As System.Windows.Forms.Label
+    Friend WithEvents DescriptionLabel As System.Windows.Forms.Label
+    Friend WithEvents DescriptionBox As System.Windows.Forms.TextBox
+    Friend WithEvents TicketLabel As System.Windows.Forms.Label
     Friend WithEvents SupTicket As System.Windows.Forms.TextBox
-    Friend WithEvents TextBox1 As System.Windows.Forms.TextBox
+    Friend WithEvents TransferNoteBox As System.Windows.Forms.TextBox
     Friend WithEvents ErrorProvider1 As System.Windows.Forms.ErrorProvider
 
 End Class

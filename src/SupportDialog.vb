@@ -9,12 +9,12 @@ Public Class SupportDialog
 
 
     ''' <summary>
-    ''' Label3 keeps its designer text; the other captions come from resources.
+    ''' TicketLabel keeps its designer text; the other captions come from resources.
     ''' </summary>
     Private Sub SupportDialog_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.Text = My.Resources.EvvaTroSupportRequest
-        Label2.Text = My.Resources.ProblemDescription
-        Label1.Text = My.Resources.Enteryouremailaddress
+        DescriptionLabel.Text = My.Resources.ProblemDescription
+        EmailLabel.Text = My.Resources.Enteryouremailaddress
         Cancel_Button.Text = My.Resources.Cancel
         Send_Button.Text = My.Resources.OK
 
@@ -26,12 +26,12 @@ Public Class SupportDialog
 
         ' Local part allows letters, digits, _ - + and dots. The domain is dotted labels or a
         ' bracketed IPv4 prefix, ending in 2 or more letters or 1 to 3 digits.
-        Dim eexpr As String = "^([a-zA-Z0-9_\-\.\+]+)@((\[[0-9]{1,3}\." & _
+        Dim emailPattern As String = "^([a-zA-Z0-9_\-\.\+]+)@((\[[0-9]{1,3}\." & _
          "[0-9]{1,3}\.[0-9]{1,3}\.)|(([a-zA-Z0-9\-]+\" & _
          ".)+))([a-zA-Z]{2,}|[0-9]{1,3})(\]?)$"
         Dim m As Match
 
-        m = Regex.Match(Me.emailadr.Text, eexpr)
+        m = Regex.Match(Me.emailadr.Text, emailPattern)
 
         If m.Success Then
             Me.ErrorProvider1.SetError(Me.emailadr, "")
@@ -46,12 +46,12 @@ Public Class SupportDialog
         End If
 
         ' A description of ten characters or more passes here, even if it is all spaces.
-        If Me.Text1.Text.Length < 10 Then
-            Me.ErrorProvider1.SetError(Me.Text1, My.Resources.PleaseDescribeYourProblem)
-            Me.Text1.Tag = Nothing
+        If Me.DescriptionBox.Text.Length < 10 Then
+            Me.ErrorProvider1.SetError(Me.DescriptionBox, My.Resources.PleaseDescribeYourProblem)
+            Me.DescriptionBox.Tag = Nothing
         End If
 
-        If Me.ErrorProvider1.GetError(Me.Text1).Length > 0 Then
+        If Me.ErrorProvider1.GetError(Me.DescriptionBox).Length > 0 Then
             Exit Sub
         End If
 
@@ -73,7 +73,7 @@ Public Class SupportDialog
         End If
 
         ' Catches a description that passed the length check but is only whitespace.
-        If Trim(Me.Text1.Text) = "" Then
+        If Trim(Me.DescriptionBox.Text) = "" Then
             MsgBox(My.Resources.Pleaseenteryoursupportquestion)
             Exit Sub
         End If
@@ -85,16 +85,16 @@ Public Class SupportDialog
 
         Dim installdate As Date = Date.Today
         Try
-            Dim serialnum As String
-            Dim hoursuntil As Integer
+            Dim serialHex As String
+            Dim dashIndex As Integer
             ' The hex text before the dash, minus the character just before it, is read as minutes
             ' after a fixed base date. For "1E0X-..." the dash is at 4, "1E0" gives 480 minutes,
             ' eight hours after the base. A dash at 0, no dash, or bad hex leaves today's date.
-            hoursuntil = myparent.pSec.serial.IndexOf("-")
-            serialnum = myparent.pSec.serial.Substring(0, hoursuntil - 1)
-            Dim numberoftinydates As Double
-            numberoftinydates = Val("&H" & serialnum)
-            installdate = DateAdd("n", numberoftinydates, New DateTime(1967, 3, 1))
+            dashIndex = myparent.pSec.serial.IndexOf("-")
+            serialHex = myparent.pSec.serial.Substring(0, dashIndex - 1)
+            Dim minutes As Double
+            minutes = Val("&H" & serialHex)
+            installdate = DateAdd("n", minutes, New DateTime(1967, 3, 1))
         Catch ex As Exception
 
         End Try
@@ -115,7 +115,7 @@ Public Class SupportDialog
         Try
             exdoc.AppendChild(exdoc.CreateComment("General Information"))
             exdoc.AppendChild(exdoc.CreateComment("Email: " & Me.emailadr.Text))
-            exdoc.AppendChild(exdoc.CreateComment("Question: " & Me.Text1.Text))
+            exdoc.AppendChild(exdoc.CreateComment("Question: " & Me.DescriptionBox.Text))
             exdoc.AppendChild(exdoc.CreateComment("Ticket: " & Me.SupTicket.Text))
             exdoc.AppendChild(exdoc.CreateComment("Registration: " & Me.myparent.pSec.regKey))
             exdoc.AppendChild(exdoc.CreateComment("Serial:" & Me.myparent.pSec.serial))
@@ -152,11 +152,11 @@ Public Class SupportDialog
         End Try
         exdoc.AppendChild(exdoc.CreateComment("QBAMSettings"))
         Try
-            Dim KEy As String
+            Dim key As String
             ' Each setting becomes "key:value". A value of Nothing throws and skips the remaining
             ' settings.
-            For Each KEy In Me.myparent.Settings.Keys
-                exdoc.AppendChild(exdoc.CreateComment(KEy & ":" & Me.myparent.Settings.Item(KEy).ToString))
+            For Each key In Me.myparent.Settings.Keys
+                exdoc.AppendChild(exdoc.CreateComment(key & ":" & Me.myparent.Settings.Item(key).ToString))
             Next
         Catch ex As Exception
 
@@ -235,7 +235,7 @@ Public Class SupportDialog
 
         Dim returnstream As System.IO.StreamReader = Nothing
         Dim webresp As System.Net.WebResponse = Nothing
-        Dim postnewpurchasestream As System.Xml.XmlTextWriter = Nothing
+        Dim requestWriter As System.Xml.XmlTextWriter = Nothing
         Dim responsestring As String = ""
         ' A network or server failure is shown, and the dialog stays open to send again.
         Try
@@ -243,9 +243,9 @@ Public Class SupportDialog
             webreq = System.Net.WebRequest.Create(supporturl)
             webreq.Method = "POST"
             webreq.ContentType = "text/xml"
-            postnewpurchasestream = New System.Xml.XmlTextWriter(webreq.GetRequestStream(), System.Text.Encoding.UTF8)
-            exdoc.WriteTo(postnewpurchasestream)
-            postnewpurchasestream.Close()
+            requestWriter = New System.Xml.XmlTextWriter(webreq.GetRequestStream(), System.Text.Encoding.UTF8)
+            exdoc.WriteTo(requestWriter)
+            requestWriter.Close()
             webresp = webreq.GetResponse
 
             returnstream = New System.IO.StreamReader(webresp.GetResponseStream())
@@ -255,7 +255,7 @@ Public Class SupportDialog
             Me.Cursor = Cursors.Default
             Exit Sub
         Finally
-            If postnewpurchasestream IsNot Nothing Then postnewpurchasestream.Close()
+            If requestWriter IsNot Nothing Then requestWriter.Close()
             If returnstream IsNot Nothing Then
                 returnstream.Close()
             End If
@@ -279,17 +279,17 @@ Public Class SupportDialog
         Me.Close()
     End Sub
 
-    Private Sub Label1_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles Label1.MouseHover
-        Label1.Cursor = Cursors.Help
+    Private Sub EmailLabel_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles EmailLabel.MouseHover
+        EmailLabel.Cursor = Cursors.Help
         ' One ToolTip for the label, made at the first hover.
         Static ttip As New ToolTip
-        ttip.SetToolTip(Me.Label1, My.Resources.PleaseEnterACorrectEmailAddressOtherwiseWeCannotAnswerYourQuestion)
+        ttip.SetToolTip(Me.EmailLabel, My.Resources.PleaseEnterACorrectEmailAddressOtherwiseWeCannotAnswerYourQuestion)
     End Sub
 
-    Private Sub Label3_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles Label3.MouseHover
-        Label3.Cursor = Cursors.Help
+    Private Sub TicketLabel_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles TicketLabel.MouseHover
+        TicketLabel.Cursor = Cursors.Help
         Static ttip As New ToolTip
-        ttip.SetToolTip(Me.Label3, My.Resources.ThereIsFreeSupportFor30DaysAfterInstallationYouCanPurchaseASupportTicketAtWwwEvvatroCom)
+        ttip.SetToolTip(Me.TicketLabel, My.Resources.ThereIsFreeSupportFor30DaysAfterInstallationYouCanPurchaseASupportTicketAtWwwEvvatroCom)
     End Sub
 
 End Class

@@ -85,18 +85,18 @@ Public Class InformationTests
             main.SupportMenu.PerformClick()
             Dim support = Application.OpenForms.OfType(Of GarvoLor.SupportDialog)().Single()
             support.emailadr.Text = "not an address"
-            support.Text1.Text = "The card form does not open."
+            support.DescriptionBox.Text = "The card form does not open."
             Ui.Run(Sub() support.Send_Button.PerformClick())
             Assert.NotEqual("", support.ErrorProvider1.GetError(support.emailadr))
             support.emailadr.Text = "owner@shop.example.com"
-            support.Text1.Text = "Help"
+            support.DescriptionBox.Text = "Help"
             Ui.Run(Sub() support.Send_Button.PerformClick())
-            Assert.NotEqual("", support.ErrorProvider1.GetError(support.Text1))
+            Assert.NotEqual("", support.ErrorProvider1.GetError(support.DescriptionBox))
             Assert.True(support.Visible)
             ' Both checked: a desk that does not answer is told, and the dialog stays to send again.
             Net.WebRequest.RegisterPrefix("https://www.support-desk.example/", New Desk)
             Desk.Refuse = True
-            support.Text1.Text = "The card form -- does not open -"
+            support.DescriptionBox.Text = "The card form -- does not open -"
             Ui.Run(Sub() support.Send_Button.PerformClick())
             Assert.Contains("The support desk did not answer.", Messages)
             Assert.True(support.Visible)
