@@ -24,7 +24,7 @@ Partial Class SelectSalesReceiptDialog
         Me.Cancel_Button = New System.Windows.Forms.Button
         Me.ListView1 = New System.Windows.Forms.ListView
         Me.TxType = CType(New System.Windows.Forms.ColumnHeader, System.Windows.Forms.ColumnHeader)
-        Me.Created = CType(New System.Windows.Forms.ColumnHeader, System.Windows.Forms.ColumnHeader)
+        Me.CreatedColumn = CType(New System.Windows.Forms.ColumnHeader, System.Windows.Forms.ColumnHeader)
         Me.Total = CType(New System.Windows.Forms.ColumnHeader, System.Windows.Forms.ColumnHeader)
         Me.TxnID = CType(New System.Windows.Forms.ColumnHeader, System.Windows.Forms.ColumnHeader)
         Me.Cashier = CType(New System.Windows.Forms.ColumnHeader, System.Windows.Forms.ColumnHeader)
@@ -68,7 +68,7 @@ Partial Class SelectSalesReceiptDialog
         '
         'ListView1
         '
-        Me.ListView1.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.TxType, Me.Customer, Me.Created, Me.Total, Me.Cashier, Me.TxnID})
+        Me.ListView1.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.TxType, Me.Customer, Me.CreatedColumn, Me.Total, Me.Cashier, Me.TxnID})
         Me.ListView1.FullRowSelect = True
         Me.ListView1.Location = New System.Drawing.Point(23, 35)
         Me.ListView1.MultiSelect = False
@@ -84,10 +84,10 @@ Partial Class SelectSalesReceiptDialog
         Me.TxType.Text = "TxnType"
         Me.TxType.Width = 80
         '
-        'Created
+        'CreatedColumn
         '
-        Me.Created.Text = "Created"
-        Me.Created.Width = 161
+        Me.CreatedColumn.Text = "Created"
+        Me.CreatedColumn.Width = 161
         '
         'Total
         '
@@ -131,7 +131,7 @@ Partial Class SelectSalesReceiptDialog
     Friend WithEvents OK_Button As System.Windows.Forms.Button
     Friend WithEvents Cancel_Button As System.Windows.Forms.Button
     Friend WithEvents ListView1 As System.Windows.Forms.ListView
-    Friend WithEvents Created As System.Windows.Forms.ColumnHeader
+    Friend WithEvents CreatedColumn As System.Windows.Forms.ColumnHeader
     Friend WithEvents Total As System.Windows.Forms.ColumnHeader
     Friend WithEvents Cashier As System.Windows.Forms.ColumnHeader
     Friend WithEvents TxnID As System.Windows.Forms.ColumnHeader

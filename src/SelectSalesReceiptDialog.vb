@@ -1,5 +1,5 @@
 ''' <summary>
-''' Provides a dialog to select a Reciept from the QBAMerchanthandler Class
+''' A dialog to choose one of the transactions that a QuickBooks query returned.
 ''' </summary>
 Public Class SelectSalesReceiptDialog
 
