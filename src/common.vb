@@ -9,7 +9,7 @@ Imports System.Collections.Specialized
 Public Module common
 
     ''' <summary>
-    ''' Rijndael key and IV of the stored batch files (ANETSTORE..., HPSSTORE...).
+    ''' Rijndael key and IV of the stored batch files (ANETSTORE..., HPSSTORE...) and of QBAMSettings.dat.
     ''' </summary>
     Public bkey() As Byte = {&H3A, &H91, &H5C, &H7E, &H12, &HD4, &H68, &HB0, &H2F, &H83, &HE5, &H49, &HA7, &H1C, &H6D, &HF2, _
                              &H55, &H0B, &HC8, &H37, &H9E, &H64, &H1A, &HD9, &H72, &H4F, &HB6, &H08, &HE3, &H2D, &H95, &H6A}
