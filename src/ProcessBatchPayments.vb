@@ -91,7 +91,7 @@ Public Class ProcessBatchPayments
             ' to deserialize the data from the stream. 
             Dim formatter As New SoapFormatter()
 
-            Dim responseStr As String
+            Dim entryText As String
 
             ' Read the file from disk. 
             ' Create the decryptor object.
@@ -118,13 +118,13 @@ Public Class ProcessBatchPayments
             objInf.Remove("__objxml")
             objInf.Remove("__txtype")
             objInf.Remove("__eventop")
-            responseStr = String.Empty
-            responseStr = responseStr & objInf.Get("NameOnCard") & vbCrLf
-            responseStr = responseStr & objInf.Get("CardNum") & " "
-            responseStr = responseStr & objInf.Get("ExpDate") & vbCrLf & vbCrLf
-            responseStr = responseStr & objInf.Get("InvNum") & vbCrLf
-            responseStr = responseStr & objInf.Get("Amount") & vbCrLf
-            TextBox1.Text = responseStr
+            entryText = String.Empty
+            entryText = entryText & objInf.Get("NameOnCard") & vbCrLf
+            entryText = entryText & objInf.Get("CardNum") & " "
+            entryText = entryText & objInf.Get("ExpDate") & vbCrLf & vbCrLf
+            entryText = entryText & objInf.Get("InvNum") & vbCrLf
+            entryText = entryText & objInf.Get("Amount") & vbCrLf
+            TextBox1.Text = entryText
             TextBox1.Enabled = False
 
         Catch e1 As SerializationException
@@ -157,7 +157,7 @@ Public Class ProcessBatchPayments
             ' to deserialize the data from the stream. 
             Dim formatter As New SoapFormatter()
 
-            Dim responseStr As String
+            Dim entryText As String
 
             ' Read the file from disk. 
             ' Create the decryptor object.
@@ -184,15 +184,15 @@ Public Class ProcessBatchPayments
             objInf.Remove("__objxml")
             objInf.Remove("__txtype")
             objInf.Remove("__eventop")
-            responseStr = String.Empty
-            responseStr = responseStr & objInf.Get("x_first_name") & " "
-            responseStr = responseStr & objInf.Get("x_last_name") & vbCrLf
-            responseStr = responseStr & objInf.Get("x_card_num") & " "
-            responseStr = responseStr & objInf.Get("x_exp_date") & vbCrLf & vbCrLf
-            responseStr = responseStr & objInf.Get("x_description") & vbCrLf
-            responseStr = responseStr & objInf.Get("x_invoice_num") & vbCrLf
-            responseStr = responseStr & objInf.Get("x_amount") & vbCrLf
-            TextBox1.Text = responseStr
+            entryText = String.Empty
+            entryText = entryText & objInf.Get("x_first_name") & " "
+            entryText = entryText & objInf.Get("x_last_name") & vbCrLf
+            entryText = entryText & objInf.Get("x_card_num") & " "
+            entryText = entryText & objInf.Get("x_exp_date") & vbCrLf & vbCrLf
+            entryText = entryText & objInf.Get("x_description") & vbCrLf
+            entryText = entryText & objInf.Get("x_invoice_num") & vbCrLf
+            entryText = entryText & objInf.Get("x_amount") & vbCrLf
+            TextBox1.Text = entryText
             TextBox1.Enabled = False
 
         Catch e1 As SerializationException
